@@ -85,7 +85,7 @@ namespace bizMusicHelper
 			SqlCeParameter[] parameters = CreateParameterArray(1);
 			parameters[0] = new SqlCeParameter("@lplRowID", lplRowID);
 			string commandText = "SELECT lpdRowID, lesDescription, lestraRowID, lesRowID," 
-				+ "    lesEndTime, lesStartTime, lpdPlayTime, lpdPauseTime "
+				+ "    lesEndTime, lesStartTime, lpdPlayTimes, lesPauseTime "
 				+ " FROM Lesson, LessonPlanDetail "
 				+ " WHERE lesRowID = lpdlesRowID"
 				+ " AND lpdlplRowID = @lplRowID " 
