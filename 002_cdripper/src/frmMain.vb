@@ -21,6 +21,7 @@ Public Class frmMain
         If m_clsDevice.DeviceCount = 0 Then
             MsgBox("Keine Laufwerke gefunden!", MsgBoxStyle.Critical)
             Application.Exit()
+            Exit Sub
         End If
 
         ' Inquiry works on the selected device, so each one is selected in turn. Setting
@@ -56,7 +57,7 @@ Public Class frmMain
         m_clsEncWMA.Mode = EncoderWMA.WMAEncoderProfile.ByIndex
         ' Codecs abholen
         For i As Integer = 0 To m_clsEncWMA.CodecCount - 1
-            cboWMACodec.Items.Add(m_clsEncWMA.Codec(i))
+            cboWMACodec.Items.Add(m_clsEncWMA.CodecName(i))
         Next
         If cboWMACodec.Items.Count > 0 Then
             cboWMACodec.SelectedIndex = 0
@@ -176,7 +177,7 @@ Public Class frmMain
 
     Private Sub mnuLVWEditTags_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuLVWEditTags.Click
         Dim intItem As Integer = lvwTracks.SelectedItems(0).Index
-
+        If frmTagEditor.ShowDialog(m_lstTags(intItem)) = Windows.Forms.DialogResult.OK Then DisplayTrackTag(intItem)
     End Sub
 
     Private Sub cboEncoder_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cboEncoder.SelectedIndexChanged

@@ -1,6 +1,6 @@
 Namespace AudioConverter
 Public Class DecoderWMF
-    Inherits AudioDecoder
+    Implements AudioDecoder
 
     Private m_clsReader As WinAPI_WMF.IWMSyncReader
 
@@ -99,31 +99,31 @@ Public Class DecoderWMF
     End Function
 
 
-    Public ReadOnly Property Bitrate() As Integer
+    Public ReadOnly Property Bitrate() As Integer Implements AudioDecoder.Bitrate
         Get
             Return CInt(m_lngBitrate)
         End Get
     End Property
 
-    Public ReadOnly Property BitsPerSample() As Integer
+    Public ReadOnly Property BitsPerSample() As Integer Implements AudioDecoder.BitsPerSample
         Get
             Return m_wfxOut.wBitsPerSample
         End Get
     End Property
 
-    Public ReadOnly Property CanSeek() As Boolean
+    Public ReadOnly Property CanSeek() As Boolean Implements AudioDecoder.CanSeek
         Get
             Return True
         End Get
     End Property
 
-    Public ReadOnly Property Channels() As Short
+    Public ReadOnly Property Channels() As Short Implements AudioDecoder.Channels
         Get
             Return m_wfxOut.nChannels
         End Get
     End Property
 
-    Public Function Close() As Boolean
+    Public Function Close() As Boolean Implements AudioDecoder.Close
         If (Not m_blnFileOpen) Then
             Return False
         End If
@@ -138,13 +138,13 @@ Public Class DecoderWMF
         Return True
     End Function
 
-    Public ReadOnly Property EndOfStream() As Boolean
+    Public ReadOnly Property EndOfStream() As Boolean Implements AudioDecoder.EndOfStream
         Get
             Return m_blnEOS
         End Get
     End Property
 
-    Public ReadOnly Property Extensions() As String()
+    Public ReadOnly Property Extensions() As String() Implements AudioDecoder.Extensions
         Get
             Dim strExt(1) As String
 
@@ -155,7 +155,7 @@ Public Class DecoderWMF
         End Get
     End Property
 
-    Public ReadOnly Property Length() As Long
+    Public ReadOnly Property Length() As Long Implements AudioDecoder.Length
         Get
             ' The duration is in 100-nanosecond units, so dividing by 10000 gives milliseconds.
             ' For example, 1,800,000,000 becomes 180,000 ms.
@@ -163,7 +163,7 @@ Public Class DecoderWMF
         End Get
     End Property
 
-    Public Function Open(strSource As String) As Boolean
+    Public Function Open(strSource As String) As Boolean Implements AudioDecoder.Open
         ' Closing first lets one instance be reopened on another file.
         Call Close()
 
@@ -434,7 +434,7 @@ Public Class DecoderWMF
     End Function
 
 
-    Public ReadOnly Property Position() As Long
+    Public ReadOnly Property Position() As Long Implements AudioDecoder.Position
         Get
             ' This is the start time of the last fetched buffer in milliseconds, not the exact
             ' read position inside it.
@@ -447,7 +447,7 @@ Public Class DecoderWMF
     ''' hold at least that many. On a False return, intSamplesRead keeps the count copied before the
     ''' data ran out.
     ''' </summary>
-    Public Function Read(ByRef sngBuffer() As Single, intSamples As Integer, ByRef intSamplesRead As Integer) As Boolean
+    Public Function Read(ByRef sngBuffer() As Single, intSamples As Integer, ByRef intSamplesRead As Integer) As Boolean Implements AudioDecoder.Read
         intSamplesRead = 0
 
         Do Until intSamplesRead >= intSamples
@@ -491,13 +491,13 @@ Public Class DecoderWMF
         Return True
     End Function
 
-    Public ReadOnly Property Samplerate() As Integer
+    Public ReadOnly Property Samplerate() As Integer Implements AudioDecoder.Samplerate
         Get
             Return m_wfxOut.nSamplesPerSec
         End Get
     End Property
 
-    Public Function Seek(seconds As Integer) As Boolean
+    Public Function Seek(seconds As Integer) As Boolean Implements AudioDecoder.Seek
         Dim lngSeekPos As Long
 
         ' For a nonzero duration the expression reduces to seconds × 10,000,000, in 100-nanosecond
@@ -522,7 +522,7 @@ Public Class DecoderWMF
         End Try
     End Function
 
-    Public ReadOnly Property Tags() As List(Of TagItem)
+    Public ReadOnly Property Tags() As List(Of TagItem) Implements AudioDecoder.Tags
         Get
             Return m_clsTags
         End Get

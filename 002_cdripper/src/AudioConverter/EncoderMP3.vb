@@ -29,7 +29,7 @@ Partial Public Class EncoderMP3
     Private m_blnStrictISO As Boolean
     Private m_Tags As List(Of TagItem)
 #Region " Properties "
-    Public Property Bitrate() As Integer Implements AudioEncoder.Bitrate
+    Public Property Bitrate() As Integer
         Get
             Return m_intBitrate
         End Get

@@ -71,7 +71,7 @@ Public Class EncoderWAV
         o.Free()
 
         Dim datasize As Integer
-        datasize = CInt(m_FileOut.Length - m_FileOut.Position + 4)
+        datasize = CInt(m_FileOut.Length - m_FileOut.Position - 4)
 
         o = GCHandle.Alloc(datasize, GCHandleType.Pinned)
         ReDim dataser(3)

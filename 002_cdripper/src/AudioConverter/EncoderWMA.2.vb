@@ -6,7 +6,7 @@ Partial Public Class EncoderWMA
 
         ' A failed count is reported as zero codecs, so callers cannot tell an error from an empty
         ' list.
-        If Not m_clsCodecInfo3.GetCodecInfoCount(guidType, pdwCodecInfoCount) = 0 Then
+        If m_clsCodecInfo3 Is Nothing OrElse Not m_clsCodecInfo3.GetCodecInfoCount(guidType, pdwCodecInfoCount) = 0 Then
             'Error or no codecs found
             Return 0
         Else
@@ -48,7 +48,7 @@ Partial Public Class EncoderWMA
         Dim intNumFormats As Integer 'Returned number of codecs
         Dim guidType As New Guid("73647561-0000-0010-8000-00AA00389B71") 'Codec type
 
-        If Not m_clsCodecInfo3.GetCodecFormatCount(guidType, Index, intNumFormats) = 0 Then
+        If m_clsCodecInfo3 Is Nothing OrElse Not m_clsCodecInfo3.GetCodecFormatCount(guidType, Index, intNumFormats) = 0 Then
             'Error or no codecs found
             Return 0
         Else

@@ -2,8 +2,8 @@ Namespace AudioConverter
 ''' <summary>
 ''' Implements a Windows Media Audio V2 encoder
 ''' </summary>
-Public Class EncoderWMA
-    Inherits AudioEncoder
+Partial Public Class EncoderWMA
+    Implements AudioEncoder
 
 #Region "Member variables"
     Private m_clsProfileManager As WinAPI_WMF.IWMProfileManager 'Profile manager interface
@@ -316,7 +316,7 @@ Public Class EncoderWMA
     ''' according to Mode and writes the tags. Returns True only once BeginWriting succeeds; on
     ''' False the writer may already exist.
     ''' </summary>
-    Public Function Init(ByVal intSamplerate As Integer, ByVal intChannels As Short, ByVal strFile As String, ByVal lstTags As System.Collections.Generic.List(Of TagItem)) As Boolean
+    Public Function Init(ByVal intSamplerate As Integer, ByVal intChannels As Short, ByVal strFile As String, ByVal lstTags As System.Collections.Generic.List(Of TagItem)) As Boolean Implements AudioEncoder.Init
         Dim ppProfile As WinAPI_WMF.IWMProfile = Nothing
         Dim pbData() As Byte
         Dim intLen As Integer
@@ -336,6 +336,7 @@ Public Class EncoderWMA
         If intSamplerate < 2 Then Return False
         If intChannels < 1 Or intChannels > 2 Then Return False
         If strFile = "" Then Return False
+        If m_clsProfileManager Is Nothing Then Return False
         ' The profile starts empty, and exactly one stream, numbered 1, is added below in either
         ' mode.
         m_clsProfileManager.CreateEmptyProfile(WinAPI_WMF.WMT_VERSION.WMT_VER_9_0, m_clsProfile)
@@ -492,7 +493,7 @@ Public Class EncoderWMA
     ''' Writes buffer_len values as one sample at the running time stamp. buffer_used stays 0 unless
     ''' the write succeeds, and then equals buffer_len.
     ''' </summary>
-    Public Function Encode(ByVal buffer_samples() As Single, ByVal buffer_len As Integer, ByRef buffer_used As Integer) As Boolean
+    Public Function Encode(ByVal buffer_samples() As Single, ByVal buffer_len As Integer, ByRef buffer_used As Integer) As Boolean Implements AudioEncoder.Encode
         'Initialize variables
         Dim pSample As WinAPI_WMF.INSSBuffer = Nothing 'Interface for buffer sample
         Dim pdwLength As Integer 'Length of buffer sample data
@@ -531,7 +532,7 @@ Public Class EncoderWMA
         Return True
     End Function
 
-    Public Function Close() As Boolean
+    Public Function Close() As Boolean Implements AudioEncoder.Close
         ' Returns False and does nothing when no file is open. EndWriting runs before the
         ' references are dropped so the file is finished.
         If m_clsWriter Is Nothing Then Return False
@@ -561,7 +562,7 @@ Public Class EncoderWMA
     ''' <summary>
     ''' Get list of extensions for output files (no dot!)
     ''' </summary>
-    Public ReadOnly Property Extensions() As String()
+    Public ReadOnly Property Extensions() As String() Implements AudioEncoder.Extensions
         Get
             Dim str(0) As String
             str(0) = "wma"
@@ -572,7 +573,7 @@ Public Class EncoderWMA
     ''' <summary>
     ''' Get or set configuration string used to store this encoder's settings
     ''' </summary>
-    Public Property ConfigString() As String
+    Public Property ConfigString() As String Implements AudioEncoder.ConfigString
         Get
             ' Only the codec and format indexes are saved, not Mode, Bitrate or VBR. Example:
             ' codec 2 and format 5 give "WMACFG 2 5".
@@ -597,7 +598,7 @@ Public Class EncoderWMA
     ''' <summary>
     ''' Get the optimal buffer size (in samples)
     ''' </summary>
-    Public ReadOnly Property OptimalBufferSize() As Integer
+    Public ReadOnly Property OptimalBufferSize() As Integer Implements AudioEncoder.OptimalBufferSize
         Get
             ' Counted as 16-bit values per Encode call.
             Return 8192

@@ -4,6 +4,9 @@ Namespace AudioConverter
 Public Module WinAPI_WinMM
     ' from winmm.h
     Public Const SEEK_CUR As Integer = 1
+    Public Enum SeekOrigin
+        CURRENT = SEEK_CUR
+    End Enum
     Public Const MMIO_FINDCHUNK As Integer = &H10
     Public Const MMIO_FINDRIFF As Integer = &H20
     Public Const MMIO_READ As Integer = &H0
