@@ -264,9 +264,9 @@ Public Class frmMain
                 Else
                     m_clsEncOGG.Mode = EncoderOGG.OggEncoderMode.Bitrate
                     ' Min, max and nominal are set to the same value, which gives a fixed bitrate.
-                    m_clsEncOGG.BitrateMax = Integer.Parse(cboOGGBitrate.Text)
-                    m_clsEncOGG.BitrateMin = Integer.Parse(cboOGGBitrate.Text)
-                    m_clsEncOGG.BitrateNominal = Integer.Parse(cboOGGBitrate.Text)
+                    m_clsEncOGG.BitrateMax = Integer.Parse(cboOGGBitrate.Text) * 1000
+                    m_clsEncOGG.BitrateMin = Integer.Parse(cboOGGBitrate.Text) * 1000
+                    m_clsEncOGG.BitrateNominal = Integer.Parse(cboOGGBitrate.Text) * 1000
                 End If
                 enc = m_clsEncOGG
 

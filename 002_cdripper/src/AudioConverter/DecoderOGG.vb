@@ -84,12 +84,12 @@ Partial Public Class DecoderOGG
 
         ptrTagData = ov_comment(m_vf, 0)
         ' A null comment pointer means the file has no comments; the tag list stays empty.
-        If ptrTagData.ToInt32 = 0 Then Exit Sub
+        If ptrTagData = IntPtr.Zero Then Exit Sub
 
         For intCount = 0 To strOggCommentTagNames.GetUpperBound(0)
             ptrTag = vorbis_comment_query(ptrTagData, strOggCommentTagNames(intCount), 0)
 
-            If ptrTag.ToInt32 <> 0 Then
+            If ptrTag <> IntPtr.Zero Then
                 strData = Runtime.InteropServices.Marshal.PtrToStringAnsi(ptrTag)
                 If Trim(strData) <> "" Then
                     m_clsTags.Add(New TagItem(strCDRipperCommentTagNames(intCount), strData))

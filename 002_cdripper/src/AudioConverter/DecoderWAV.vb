@@ -17,7 +17,7 @@ Namespace AudioConverter
 
         Private Const OutputBufferMS = 500
 
-        Private m_acmStream As Integer
+        Private m_acmStream As IntPtr
         Private m_btInput() As Byte
         Private m_btOutput() As Byte
         Private m_sngOutput() As Single
@@ -229,8 +229,8 @@ Namespace AudioConverter
                 .cbStruct = Marshal.SizeOf(strmConvert)
                 .cbSrcLength = intInLen
                 .cbDstLength = intOutLen
-                .pbDst = hdlACMout.AddrOfPinnedObject().ToInt32
-                .pbSrc = hdlACMIn.AddrOfPinnedObject().ToInt32
+                .pbDst = hdlACMout.AddrOfPinnedObject()
+                .pbSrc = hdlACMIn.AddrOfPinnedObject()
             End With
 
             Marshal.StructureToPtr(strmConvert, p, False)
@@ -416,7 +416,7 @@ Namespace AudioConverter
         End Function
         Private Function GetWavChunkPos(ByVal strFile As String, ByVal strChunk As String) As WinAPI_WinMM.ChunkInfo
             Dim lngError As Integer
-            Dim hWav As Integer
+            Dim hWav As IntPtr
             Dim strParent As New WinAPI_WinMM.MMCKINFO
             Dim strChild As New WinAPI_WinMM.MMCKINFO
             Dim strInfo As New WinAPI_WinMM.MMIOINFO

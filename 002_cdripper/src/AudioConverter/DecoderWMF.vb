@@ -172,6 +172,7 @@ Public Class DecoderWMF
         Dim intPassword As New IntPtr(0)
 
         intRes = WinAPI_WMF.WMCreateSyncReader(intPassword, WinAPI_WMF.WMT_RIGHTS.WMT_RIGHT_PLAYBACK, m_clsReader)
+        If intRes <> 0 Then Return False
 
         If (m_clsReader.Open(strSource) <> 0) Then
             Return False

@@ -15,7 +15,7 @@ Partial Public Class EncoderMP3
         If m_clsFile Is Nothing Then Return False
 
         outdata_handle = System.Runtime.InteropServices.GCHandle.Alloc(l_bytarrBuffer, System.Runtime.InteropServices.GCHandleType.Pinned)
-        retcode = WinAPI_Lame.lame_encode_flush_nogap(m_pFormat, outdata_handle.AddrOfPinnedObject(), l_bytarrBuffer.Length)
+        retcode = WinAPI_Lame.lame_encode_flush(m_pFormat, outdata_handle.AddrOfPinnedObject(), l_bytarrBuffer.Length)
         outdata_handle.Free()
         If retcode > 0 Then m_clsFile.Write(l_bytarrBuffer, 0, retcode)
 

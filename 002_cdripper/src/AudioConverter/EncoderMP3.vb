@@ -392,6 +392,8 @@ Partial Public Class EncoderMP3
 
         Dim pnt As IntPtr = Runtime.InteropServices.Marshal.AllocHGlobal( _
             Runtime.InteropServices.Marshal.SizeOf(l_clsTags))
+        ' Cleared first: Mono's marshaller leaves the bytes after a field's text as they were.
+        Runtime.InteropServices.Marshal.Copy(l_bytBuffer, 0, pnt, l_bytBuffer.Length)
         ' fDeleteOld is False because the memory is newly allocated.
         Runtime.InteropServices.Marshal.StructureToPtr(l_clsTags, pnt, False)
         Runtime.InteropServices.Marshal.Copy(pnt, l_bytBuffer, 0, _

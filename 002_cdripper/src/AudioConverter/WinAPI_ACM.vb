@@ -2,8 +2,8 @@ Imports System.Runtime.InteropServices
 
 Namespace AudioConverter
 ''' <summary>
-''' Handles and buffer pointers here are 32-bit Integers, so these declarations only fit a 32-bit
-''' process.
+''' The stream calls take the handle and buffer pointers at pointer width; acmStreamReset and
+''' AcmFormatChooseA, which nothing calls, still hold handles as 32-bit Integers.
 ''' </summary>
 Public Module WinAPI_ACM
     ' from ACMHeader.h
@@ -50,33 +50,33 @@ Public Module WinAPI_ACM
     <StructLayout(LayoutKind.Sequential)> _
         Public Class AcmStreamHeader
         ''' <summary>
-        ''' Set to the marshaled size: 11 Integers plus the 10-element reserved array make 84 bytes.
+        ''' Set to the marshaled size: 104 bytes in a 64-bit process, where the pointers take 8.
         ''' </summary>
         Public cbStruct As Integer
         Public fdwStatus As Integer
         Public dwUser As Integer
-        Public pbSrc As Integer
+        Public pbSrc As IntPtr
         Public cbSrcLength As Integer
         Public cbSrcLengthUsed As Integer
         Public dwSrcUser As Integer
-        Public pbDst As Integer
+        Public pbDst As IntPtr
         Public cbDstLength As Integer
         Public cbDstLengthUsed As Integer
         Public dwDstUser As Integer
         ' Don't remove! Needed to keep 32 byte alignment
         <MarshalAs(UnmanagedType.ByValArray, SizeConst:=10)> Public dwRsvdDriver As Integer()
     End Class
-    Public Declare Function acmStreamSize Lib "msacm32" (ByVal has As Integer, ByVal cbInput As Integer, ByRef pdwOutputBytes As Integer, ByVal fdwSize As Integer) As Integer
-    Public Declare Function acmStreamPrepareHeader Lib "msacm32" Alias "acmStreamPrepareHeader" (ByVal has As Integer, ByVal pAsh As IntPtr, ByVal dwPreprare As Integer) As Integer
-    Public Declare Function acmStreamUnprepareHeader Lib "msacm32" Alias "acmStreamUnprepareHeader" (ByVal has As Integer, ByVal pAsh As IntPtr, ByVal fdwUnprepare As Integer) As Integer
+    Public Declare Function acmStreamSize Lib "msacm32" (ByVal has As IntPtr, ByVal cbInput As Integer, ByRef pdwOutputBytes As Integer, ByVal fdwSize As Integer) As Integer
+    Public Declare Function acmStreamPrepareHeader Lib "msacm32" Alias "acmStreamPrepareHeader" (ByVal has As IntPtr, ByVal pAsh As IntPtr, ByVal dwPreprare As Integer) As Integer
+    Public Declare Function acmStreamUnprepareHeader Lib "msacm32" Alias "acmStreamUnprepareHeader" (ByVal has As IntPtr, ByVal pAsh As IntPtr, ByVal fdwUnprepare As Integer) As Integer
     ''' <summary>
     ''' pHas receives the stream handle, and the format pointers must reference marshaled
     ''' WaveFormatEx data. A return of 0 means success.
     ''' </summary>
-    Public Declare Function acmStreamOpen Lib "msacm32" Alias "acmStreamOpen" (ByRef pHas As Integer, ByVal had As Integer, ByVal pwfxSrc As IntPtr, ByVal pwfxDst As IntPtr, ByVal pwfltr As Integer, ByVal dwCallback As Integer, ByVal dwInstance As Integer, ByVal fdwOpen As Integer) As Integer
-    Public Declare Function acmStreamConvert Lib "msacm32" Alias "acmStreamConvert" (ByVal has As Integer, ByVal pAsh As IntPtr, ByVal fdwConvert As Integer) As Integer
+    Public Declare Function acmStreamOpen Lib "msacm32" Alias "acmStreamOpen" (ByRef pHas As IntPtr, ByVal had As IntPtr, ByVal pwfxSrc As IntPtr, ByVal pwfxDst As IntPtr, ByVal pwfltr As IntPtr, ByVal dwCallback As IntPtr, ByVal dwInstance As IntPtr, ByVal fdwOpen As Integer) As Integer
+    Public Declare Function acmStreamConvert Lib "msacm32" Alias "acmStreamConvert" (ByVal has As IntPtr, ByVal pAsh As IntPtr, ByVal fdwConvert As Integer) As Integer
     Public Declare Function acmStreamReset Lib "msacm32" Alias "acmStreamReset" (ByVal has As Integer, ByVal fdwReset As Integer) As Integer
-    Public Declare Function acmStreamClose Lib "msacm32" Alias "acmStreamClose" (ByVal has As Integer, ByVal fdwClose As Integer) As Integer
+    Public Declare Function acmStreamClose Lib "msacm32" Alias "acmStreamClose" (ByVal has As IntPtr, ByVal fdwClose As Integer) As Integer
 
     ''' <summary>
     ''' ANSI variant. cbStruct must hold its marshaled size, and pWfx must point to cbWfx writable

@@ -153,6 +153,12 @@ Public Module WinAPI_Lame
     <DllImport(LAME_DLL, CallingConvention:=CallingConvention.Cdecl)>
     Public Function lame_encode_flush_nogap(ByVal lgf As IntPtr, ByVal mp3buf As IntPtr, ByVal mp3buf_size As Integer) As Integer
     End Function
+    ''' <summary>
+    ''' Encodes the samples still buffered, padded to a whole frame, and emits the last frames.
+    ''' </summary>
+    <DllImport(LAME_DLL, CallingConvention:=CallingConvention.Cdecl)>
+    Public Function lame_encode_flush(ByVal lgf As IntPtr, ByVal mp3buf As IntPtr, ByVal mp3buf_size As Integer) As Integer
+    End Function
     <DllImport(LAME_DLL, CallingConvention:=CallingConvention.Cdecl)>
     Public Function lame_get_bWriteVbrTag(ByVal lgf As IntPtr) As Integer
     End Function

@@ -69,16 +69,16 @@ Public Module WinAPI_WinMM
     ''' <summary>
     ''' Returns the new file position, or -1 on failure.
     ''' </summary>
-    Public Declare Function mmioSeek Lib "winmm" (ByVal hMmio As Integer, ByVal lOffset As Integer, ByVal lOrigin As Integer) As Integer
+    Public Declare Function mmioSeek Lib "winmm" (ByVal hMmio As IntPtr, ByVal lOffset As Integer, ByVal lOrigin As Integer) As Integer
     ''' <summary>
     ''' Set fccType before MMIO_FINDRIFF, or ckid before MMIO_FINDCHUNK. On a return of 0, ckSize
     ''' and dwDataOffset locate the chunk data.
     ''' </summary>
-    Public Declare Function mmioDescend Lib "winmm" (ByVal hMmio As Integer, <MarshalAs(UnmanagedType.LPStruct)> ByVal lpck As MMCKINFO, <MarshalAs(UnmanagedType.LPStruct)> ByVal lpckParent As MMCKINFO, ByVal uFlags As Integer) As Integer
+    Public Declare Function mmioDescend Lib "winmm" (ByVal hMmio As IntPtr, <MarshalAs(UnmanagedType.LPStruct)> ByVal lpck As MMCKINFO, <MarshalAs(UnmanagedType.LPStruct)> ByVal lpckParent As MMCKINFO, ByVal uFlags As Integer) As Integer
     ''' <summary>
     ''' Same entry point with the parent passed as 0, a null pointer, for the top-level RIFF search.
     ''' </summary>
-    Public Declare Function mmioDescendParent Lib "winmm" Alias "mmioDescend" (ByVal hMmio As Integer, <MarshalAs(UnmanagedType.LPStruct)> ByVal lpck As MMCKINFO, ByVal x As Integer, ByVal uFlags As Integer) As Integer
+    Public Declare Function mmioDescendParent Lib "winmm" Alias "mmioDescend" (ByVal hMmio As IntPtr, <MarshalAs(UnmanagedType.LPStruct)> ByVal lpck As MMCKINFO, ByVal x As IntPtr, ByVal uFlags As Integer) As Integer
     ''' <summary>
     ''' Packs four characters into an Integer with the first in the lowest byte, so "data" gives
     ''' &amp;H61746164.
@@ -86,12 +86,12 @@ Public Module WinAPI_WinMM
     <DllImport("winmm", EntryPoint:="mmioStringToFOURCC", CharSet:=CharSet.Ansi)>
     Public Function mmioStringToFOURCC(ByVal sz As String, ByVal uFlags As Integer) As Integer
     End Function
-    Public Declare Function mmioClose Lib "winmm" (ByVal hMmio As Integer, ByVal uFlags As Integer) As Integer
+    Public Declare Function mmioClose Lib "winmm" (ByVal hMmio As IntPtr, ByVal uFlags As Integer) As Integer
     ''' <summary>
     ''' Returns 0 on failure. lpmmioinfo may be Nothing, which marshals as a null pointer.
     ''' </summary>
     <DllImport("winmm", EntryPoint:="mmioOpen", CharSet:=CharSet.Ansi)>
-    Public Function mmioOpen(ByVal szFileName As String, <MarshalAs(UnmanagedType.LPStruct)> ByVal lpmmioinfo As MMIOINFO, ByVal dwOpenFlags As Integer) As Integer
+    Public Function mmioOpen(ByVal szFileName As String, <MarshalAs(UnmanagedType.LPStruct)> ByVal lpmmioinfo As MMIOINFO, ByVal dwOpenFlags As Integer) As IntPtr
     End Function
 End Module
 End Namespace
