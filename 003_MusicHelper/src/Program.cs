@@ -18,6 +18,8 @@ namespace MusicHelper
             // Must run before any window exists, so it comes before the splash screen; called
             // later, it throws.
             Application.SetCompatibleTextRenderingDefault(false);
+            Application.ThreadException += new ThreadExceptionEventHandler(Application_ThreadException);
+            AppDomain.CurrentDomain.UnhandledException += new UnhandledExceptionEventHandler(CurrentDomain_UnhandledException);
             frmSplash.ShowSplash();
             Application.Run(new frmMain());
         }

@@ -61,6 +61,7 @@ namespace MusicHelper
             // and its tree, grid and selection survive being shown again.
             if(!Code.AppObject.ExitApplication)
             {
+                e.Cancel = true;
                 Hide();
             }
         }
@@ -286,11 +287,10 @@ namespace MusicHelper
                 DevExpress.XtraTreeList.TreeListHitInfo info = tree.CalcHitInfo(new Point(e.X, e.Y));
                 if (info.HitInfoType == DevExpress.XtraTreeList.HitInfoType.Cell)
                 {
-                    // Stores the node that was focused before the click, then moves focus to the
-                    // clicked node. Moving focus raises FocusedNodeChanged, which can reassign
-                    // selectedTrack before the menu opens.
-                    selectedTrack = tree.FocusedNode;
+                    // Moves focus to the clicked node, then stores it. Moving focus raises
+                    // FocusedNodeChanged, which forgets a title node; Delete acts on the stored node.
                     tree.FocusedNode = info.Node;
+                    selectedTrack = tree.FocusedNode;
                     this.pmeTitles.ShowPopup(Control.MousePosition);
                 }
                 else if (info.HitInfoType == DevExpress.XtraTreeList.HitInfoType.Empty)

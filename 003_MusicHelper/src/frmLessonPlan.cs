@@ -132,9 +132,8 @@ namespace MusicHelper
             this.grdLessons.DataSource = lessons;
         }
         /// <summary>
-        /// Counters go back to 0 on every press, so a replay starts the plan fresh. The track comes
-        /// from the lesson of the last ticked row. StartCycle reloads only the lesson, never the
-        /// track, so that one track is used for all cycles.
+        /// Counters go back to 0 on every press, so a replay starts the plan fresh. StartCycle
+        /// loads each lesson with its own track, as a plan's lessons may lie on different tracks.
         /// </summary>
         private void btnPlayPlan_Click(object sender, EventArgs e)
         {
@@ -167,7 +166,8 @@ namespace MusicHelper
                 // load the track of the 'lesson' to play
                 this.trackEntity = dal.TrackGetOne(this.lessonEntity.lestraRowID);
 
-                // lesson cycle done handler
+                // lesson cycle done handler, subscribed once however often Play is pressed
+                this.Lesson.LessonCycleDone -= new System.EventHandler(this.Lesson_LessonCycleDone);
                 this.Lesson.LessonCycleDone += new System.EventHandler(this.Lesson_LessonCycleDone);
 
                 // start the loop
@@ -221,8 +221,9 @@ namespace MusicHelper
 
             if (!string.IsNullOrEmpty(this.currentLessonRowID))
             {
-                // load the current 'lesson'
+                // load the current 'lesson' and its track
                 this.lessonEntity = dal.GetLesson(this.currentLessonRowID);
+                this.trackEntity = dal.TrackGetOne(this.lessonEntity.lestraRowID);
 
                 // load the lesson
                 Lesson.LoadLesson(EnumHelper.LessonMode.Lesson, trackEntity, lessonEntity);

@@ -37,7 +37,7 @@ namespace MusicHelper.Tests
 
         protected string AddLesson(string traRowID, string description, string start, string end)
         {
-            dal.InsertLesson(new LessonEntity { lestraRowID = traRowID, lesDescription = description, lesStartTime = start, lesEndTime = end, lesPauseTime = "2", lesLessonTime = "00:10" });
+            dal.InsertLesson(new LessonEntity { lestraRowID = traRowID, lesDescription = description, lesStartTime = start, lesEndTime = end, lesPauseTime = "0", lesLessonTime = "00:10" });
             foreach (DataRow row in dal.GetLessons(traRowID).Rows)
                 if (row["lesDescription"].ToString() == description)
                     return row["lesRowID"].ToString();
