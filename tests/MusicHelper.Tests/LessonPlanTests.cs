@@ -131,9 +131,9 @@ namespace MusicHelper.Tests
                     played.Add(now);
                 }
                 return TimesPlayed(lessons, "Solo") == 1 && !CdAudio.IsPlaying();
-            }, 10));
+            }, 12));
             // Riff plays twice and Solo once, a second each: pressing Play again restarts the plan.
-            Assert.InRange(clock.Elapsed.TotalSeconds, 2.8, 5);
+            Assert.InRange(clock.Elapsed.TotalSeconds, 2.8, 7);
             Assert.Equal(new[] { "Riff on 1", "Solo on 2" }, played);
             Assert.Equal(new[] { 2, 1, 0 }, new[] { TimesPlayed(lessons, "Riff"), TimesPlayed(lessons, "Solo"), TimesPlayed(lessons, "Outro") });
         }

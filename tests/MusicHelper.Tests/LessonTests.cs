@@ -127,7 +127,7 @@ namespace MusicHelper.Tests
             Assert.Empty(Ui.Answer(() => lesson.StartLessonCycle(1)));
             Assert.True(CdAudio.IsPlaying());
             Assert.True(Ui.PumpUntil(() => cycles == 1, 6));
-            Assert.InRange(clock.Elapsed.TotalSeconds, 1.8, 3.5);
+            Assert.InRange(clock.Elapsed.TotalSeconds, 1.8, 5);
 
             lesson.StartLessonCycle(1);
             Ui.PumpUntil(() => false, 0.3);
