@@ -282,9 +282,9 @@ Public Class frmMain
             If lvwTracks.Items(i).Checked Then
                 Dim track As AudioTagging.TrackInfo = m_lstTags(i)
 
-                ' The number comes from the zero-based list index, so the first track is written
-                ' as "00". Tag text goes into the file name unchanged.
-                file = path & track.Artist & " - " & track.Album & " - " & Format(i, "00") & " - " & track.Title & "." & enc.Extensions(0)
+                ' The number is the one-based track number, so the first track is written
+                ' as "01". Tag text goes into the file name unchanged.
+                file = path & track.Artist & " - " & track.Album & " - " & Format(i + 1, "00") & " - " & track.Title & "." & enc.Extensions(0)
 
 
                 Dim tags As New List(Of TagItem)
@@ -293,13 +293,13 @@ Public Class frmMain
                 tags.Add(New TagItem("title", m_lstTags(i).Title))
 
                 If Not RipTrack(i, enc, tags, file) Then
-                    MsgBox("Konnte Track " & i & " nicht rippen!", MsgBoxStyle.Exclamation)
+                    MsgBox("Konnte Track " & i + 1 & " nicht rippen!", MsgBoxStyle.Exclamation)
                 End If
             End If
 
             prgTotal.Value = i
-            ' For example, i = 4 of 10 items shows 40.
-            lblPrgTotal.Text = CInt((i / lvwTracks.Items.Count) * 100)
+            ' For example, i = 3 (the fourth) of 10 items shows 40.
+            lblPrgTotal.Text = CInt(((i + 1) / lvwTracks.Items.Count) * 100)
 
             If m_blnCancel Then
                 Exit For
