@@ -55,11 +55,16 @@ namespace bizMusicHelper
 					cmd.Parameters.AddWithValue(param.ParameterName, param.Value);
 				}
 			}
-			// Not closed when ExecuteNonQuery throws; the connection is left to the garbage
-			// collector.
+			// Closed also when ExecuteNonQuery throws.
 			cn.Open();
-			cmd.ExecuteNonQuery();
-			cn.Close();
+			try
+			{
+				cmd.ExecuteNonQuery();
+			}
+			finally
+			{
+				cn.Close();
+			}
 		}
 		public DataTable GetDataSet(string commandText, SqlCeParameter[] parameters)
 		{
