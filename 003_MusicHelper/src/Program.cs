@@ -56,8 +56,9 @@ namespace MusicHelper
             {
                 string errorMsgDetailed = ExceptionHandling.GetFullExceptionInfo((Exception)e.ExceptionObject); 
                 frmErrorHandler err = new frmErrorHandler(errorMsg, errorMsgDetailed);
-                // Show rather than ShowDialog, so the handler returns without waiting.
-                err.Show();
+                // ShowDialog, so the report stays up until closed: the runtime may end the
+                // process once this handler returns, and a worker thread has no message loop.
+                err.ShowDialog();
             }
         }
 

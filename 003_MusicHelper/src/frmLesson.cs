@@ -134,6 +134,7 @@ namespace MusicHelper
                 // the tree.
                 GetLessons(traRowID);
             }
+            newLesson.Dispose();
         }
 
         private void tlTitles_FocusedNodeChanged(object sender, DevExpress.XtraTreeList.FocusedNodeChangedEventArgs e)
@@ -148,10 +149,10 @@ namespace MusicHelper
                 GetLessons(traRowID);
                 if (trackEntity != null)
                 {
-                    // Track nodes are only ever appended under a title node in LoadTitleTreeView,
-                    // so ParentNode is present for a track.
-                    String Title = selectedTrack.ParentNode.GetDisplayText("description");
-                    Title = Title + " - " + trackEntity.traDescription;
+                    // A track dragged to the root has no title node above it; the label then
+                    // names the track alone.
+                    String Title = selectedTrack.ParentNode == null ? "" : selectedTrack.ParentNode.GetDisplayText("description") + " - ";
+                    Title = Title + trackEntity.traDescription;
                     this.lblTrackDescription.Text = Title;
                 }
                 // GetLessons has just replaced DataSource with a DataTable, so the cast holds.
@@ -201,8 +202,14 @@ namespace MusicHelper
                         MessageBoxDefaultButton.Button2) == DialogResult.Yes)
                     {
                         dal.DeleteLesson(row["lesRowID"]);
-                        // Reloads the grid from the data layer so the deleted lesson disappears.
+                        // Reloads the grid from the data layer so the deleted lesson disappears;
+                        // with none left, the lesson panel is disabled as for a track without any.
                         GetLessons(traRowID);
+                        if (((DataTable)grdLessons.DataSource).Rows.Count == 0)
+                        {
+                            grvLessons.FocusedRowHandle = -1;
+                            Lesson.SetControlState(false);
+                        }
                     }
                 }
             }

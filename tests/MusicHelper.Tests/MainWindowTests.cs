@@ -92,6 +92,23 @@ namespace MusicHelper.Tests
             Assert.Contains("System.InvalidOperationException: Outer failure", details);
             Assert.Contains("System.ArgumentException: Inner cause", details);
             Assert.Contains("AnExceptionNobodyCaughtShowsItsMessageAndDetails", details);
+
+            // From any thread the report stays up until it is closed: the process may end after.
+            bool returned = false, upWhileWaiting = false;
+            System.Windows.Forms.Timer timer = new System.Windows.Forms.Timer { Interval = 50 };
+            timer.Tick += delegate
+            {
+                foreach (frmErrorHandler report in Ui.OpenForms<frmErrorHandler>())
+                {
+                    upWhileWaiting = !returned;
+                    report.Close();
+                }
+            };
+            timer.Start();
+            Program.CurrentDomain_UnhandledException(this, new UnhandledExceptionEventArgs(error, true));
+            returned = true;
+            timer.Stop();
+            Assert.True(upWhileWaiting);
         }
     }
 }
