@@ -75,8 +75,9 @@ Public Class AudioDecoderThread
 
                 Case DecoderActions.Terminate 'exit thread
 
-                    ' After the worker exits, ThreadDoAction sends nothing, so later calls only
-                    ' return the last stored result.
+                    ' A file still open is closed first. After the worker exits, ThreadDoAction
+                    ' sends nothing, so later calls only return the last stored result.
+                    If Not clsInputFile Is Nothing Then clsInputFile.Close()
                     m_hCallerEvent.Set()
 
                     Exit Do
@@ -97,6 +98,7 @@ Public Class AudioDecoderThread
                             m_intBitrate = clsInputFile.Bitrate
                             m_intBitsPerSample = clsInputFile.BitsPerSample
                             m_blnCanSeek = clsInputFile.CanSeek
+                            m_blnEndOfStream = clsInputFile.EndOfStream
                             m_clsTags = clsInputFile.Tags
 
                             m_blnResult = True
@@ -121,6 +123,7 @@ Public Class AudioDecoderThread
                         m_intBitrate = 0
                         m_lngPosition = 0
                         m_lngDuration = 0
+                        m_blnEndOfStream = False
                         m_clsTags = Nothing
 
                         clsInputFile = Nothing
@@ -145,7 +148,7 @@ Public Class AudioDecoderThread
                             m_lngPosition = clsInputFile.Position
                         End If
 
-                        ' EndOfStream is only refreshed here, so a seek does not clear it.
+                        ' EndOfStream is refreshed after each read, open and seek.
                         m_blnEndOfStream = clsInputFile.EndOfStream
                     Else
                         m_blnResult = False
@@ -162,6 +165,7 @@ Public Class AudioDecoderThread
                         End If
 
                         m_blnResult = clsInputFile.Seek(m_intSeekSeconds)
+                        m_blnEndOfStream = clsInputFile.EndOfStream
 
                         'Report position after the next read?
                         If m_udeTimeMode = TimeReportMode.AfterNextRead Then
@@ -330,9 +334,11 @@ Public Class AudioDecoderThread
             If disposing Then
             End If
 
-            ' Stops the worker thread. disposedValue keeps a second Dispose from sending another
-            ' Terminate.
+            ' Stops the worker thread, then releases its two events. disposedValue keeps a second
+            ' Dispose from sending another Terminate.
             ThreadDoAction(DecoderActions.Terminate)
+            m_hThreadEvent.Close()
+            m_hCallerEvent.Close()
         End If
         Me.disposedValue = True
     End Sub

@@ -85,12 +85,17 @@ Public Class TagReader
         Dim struc As New StructID3v1
         Dim lst As New System.Collections.Generic.List(Of TagItem)
 
-        fs = New IO.FileStream(strFile, IO.FileMode.Open)
+        ' Opened for reading only, so a read-only file, or one another program holds open for
+        ' reading, can be read.
+        fs = New IO.FileStream(strFile, IO.FileMode.Open, IO.FileAccess.Read)
         ' Files shorter than 128 bytes make Seek throw an IOException, and a missing file throws
-        ' on open.
-        fs.Seek(-128, System.IO.SeekOrigin.End)
-        fs.Read(ar, 0, 128)
-        fs.Close()
+        ' on open; the file is closed either way.
+        Try
+            fs.Seek(-128, System.IO.SeekOrigin.End)
+            fs.Read(ar, 0, 128)
+        Finally
+            fs.Close()
+        End Try
 
         'Convert to structure
         intHandle = System.Runtime.InteropServices.GCHandle.Alloc(ar, Runtime.InteropServices.GCHandleType.Pinned)

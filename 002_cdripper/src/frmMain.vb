@@ -276,6 +276,8 @@ Public Class frmMain
 
         cmdRip.Enabled = False
         cmdCancel.Enabled = True
+        ' Another drive must not be chosen while the rip reads the track lists.
+        cboDevice.Enabled = False
         prgTotal.Maximum = (lvwTracks.Items.Count - 1)
 
         For i As Integer = 0 To lvwTracks.Items.Count - 1
@@ -308,6 +310,7 @@ Public Class frmMain
 
         cmdRip.Enabled = True
         cmdCancel.Enabled = False
+        cboDevice.Enabled = True
         ' The flag is reset so that the next rip is not cancelled at once.
         m_blnCancel = False
     End Sub
@@ -317,6 +320,7 @@ Public Class frmMain
         Dim hdl As New System.Runtime.InteropServices.GCHandle
         Dim max As Integer = 0
         Dim read As Integer = 0
+        Dim ok As Boolean = True
 
         ' A raw CD audio sector is 2352 bytes, so this is the number of whole sectors per
         ' transfer. For example, a 65536-byte limit gives 27 sectors (63504 bytes).
@@ -345,6 +349,8 @@ Public Class frmMain
                 End If
 
                 If Scsi.Commands.ReadCD(m_clsDevice, pos, read, Scsi.Commands.ReadCDFlags.Raw, hdl.AddrOfPinnedObject, read * 2352) <> Scsi.Spti.ScsiStatus.Good Then
+                    ' A failed read ends the track as not ripped.
+                    ok = False
                     Exit Do
                 End If
 
@@ -383,7 +389,7 @@ Public Class frmMain
             hdl.Free()
             encoder.Close()
 
-            Return True
+            Return ok
         End If
 
         Return False

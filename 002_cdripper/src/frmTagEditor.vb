@@ -63,7 +63,7 @@ Public Class frmTagEditor
     ''' <param name="owner">A <see cref="IWin32Window"/> that will own this window.</param>
     ''' <param name="item">An existing <see cref="TrackInfo"/> structure to be modified.</param>
     ''' <returns>The result from calling ShowDialog on the underlying Form</returns>
-    Public Overloads Function ShowDialog(ByRef owner As System.Windows.Forms.IWin32Window, ByVal item As TrackInfo) As System.Windows.Forms.DialogResult
+    Public Overloads Function ShowDialog(ByRef owner As System.Windows.Forms.IWin32Window, ByRef item As TrackInfo) As System.Windows.Forms.DialogResult
         Me.txtArtist.Text = item.Artist
         Me.txtAlbum.Text = item.Album
         Me.txtTitle.Text = item.Title

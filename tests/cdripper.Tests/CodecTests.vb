@@ -57,9 +57,11 @@ Public Class CodecTests
         Assert.InRange(x, 1, l)
         Dim dp As Integer = CInt(b(l + 21)) << 16 Or CInt(b(l + 22)) << 8 Or b(l + 23)
         Assert.Equal(44100, Net.IPAddress.NetworkToHostOrder(BitConverter.ToInt32(b, x + 8)) * 1152 - (dp >> 12) - (dp And &HFFF))
-        ' The fields come back with the tag block's zero padding.
-        Assert.Equal({"Title=Sine", "Artist=Tester", "Album=Tones"},
-                     TagReader.ReadID3v1(file).ConvertAll(Function(t) t.Name & "=" & t.Value.TrimEnd(ChrW(0))).ToArray())
+        ' The fields come back with the tag block's zero padding, also while a player reads the file.
+        Using IO.File.Open(file, IO.FileMode.Open, IO.FileAccess.Read, IO.FileShare.Read)
+            Assert.Equal({"Title=Sine", "Artist=Tester", "Album=Tones"},
+                         TagReader.ReadID3v1(file).ConvertAll(Function(t) t.Name & "=" & t.Value.TrimEnd(ChrW(0))).ToArray())
+        End Using
     End Sub
 
     <Fact>
@@ -75,6 +77,10 @@ Public Class CodecTests
             Assert.False(enc.Init(44100, 0, TempFile(), Nothing))
             Assert.False(enc.Init(44100, 3, TempFile(), Nothing))
         Next
+        ' A bitrate Vorbis cannot set up fails Init and leaves nothing open for Close.
+        Dim ogg As New EncoderOGG With {.Mode = EncoderOGG.OggEncoderMode.Bitrate, .BitrateMin = 1, .BitrateMax = 1, .BitrateNominal = 1}
+        Assert.False(ogg.Init(44100, 2, TempFile(), Nothing))
+        Assert.False(ogg.Close())
     End Sub
 
     <Fact>
@@ -102,6 +108,14 @@ Public Class CodecTests
                     err += (got(i) - src(i)) ^ 2
                 Next
                 Assert.InRange(err, 0, 0.01 * 0.125 * src.Length)
+                ' At the end, a seek back or opening the file again starts the stream anew.
+                Assert.True(dec.EndOfStream)
+                Assert.True(dec.Seek(0))
+                Assert.False(dec.EndOfStream)
+                ReadAll(dec)
+                dec.Close()
+                Assert.True(dec.Open(file))
+                Assert.False(dec.EndOfStream)
                 dec.Close()
             End Using
         Next

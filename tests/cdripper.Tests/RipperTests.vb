@@ -1,6 +1,6 @@
 ''' <summary>
-''' What cdripper does without a window: the track list from a TOC (positions, lengths, types), the
-''' sector arithmetic of a rip, the WAV file it writes, and WMA without Windows Media.
+''' What cdripper does: the track list from a TOC (positions, lengths, types), the sector arithmetic
+''' of a rip, the WAV file it writes, WMA without Windows Media, and the tag editor.
 ''' </summary>
 Public Class RipperTests
     ''' <summary>
@@ -77,27 +77,45 @@ Public Class RipperTests
         Dim enc As New EncoderWAV
         Try
             Assert.True(enc.Init(44100, 2, file, Nothing))
-            Assert.True(enc.Encode(New Single() {0.5, -0.5, 1, -1}, 4, 0))
+            ' Samples beyond full scale are clipped to it.
+            Assert.True(enc.Encode(New Single() {0.5, -0.5, 1, -1, 1.01, -1.01}, 6, 0))
             enc.Close()
 
             Dim b = IO.File.ReadAllBytes(file)
-            Assert.Equal(52, b.Length)
+            Assert.Equal(56, b.Length)
             Assert.Equal("RIFF", Text.Encoding.ASCII.GetString(b, 0, 4))
-            Assert.Equal(44, BitConverter.ToInt32(b, 4))
+            Assert.Equal(48, BitConverter.ToInt32(b, 4))
             Assert.Equal("WAVEfmt ", Text.Encoding.ASCII.GetString(b, 8, 8))
             Assert.Equal(2, BitConverter.ToInt16(b, 22))
             Assert.Equal(44100, BitConverter.ToInt32(b, 24))
             Assert.Equal(176400, BitConverter.ToInt32(b, 28))
             Assert.Equal(16, BitConverter.ToInt16(b, 34))
             Assert.Equal("data", Text.Encoding.ASCII.GetString(b, 36, 4))
-            Assert.Equal(8, BitConverter.ToInt32(b, 40))
+            Assert.Equal(12, BitConverter.ToInt32(b, 40))
             Assert.Equal(16384, BitConverter.ToInt16(b, 44))
             Assert.Equal(-16384, BitConverter.ToInt16(b, 46))
             Assert.Equal(32767, BitConverter.ToInt16(b, 48))
             Assert.Equal(-32767, BitConverter.ToInt16(b, 50))
+            Assert.Equal(32767, BitConverter.ToInt16(b, 52))
+            Assert.Equal(-32767, BitConverter.ToInt16(b, 54))
         Finally
             IO.File.Delete(file)
         End Try
+    End Sub
+
+    <Fact>
+    Public Sub TagEditorOkWritesTheEditsBackToTheTrack()
+        Dim item As New TrackInfo("Neuer Artist", "Neues Album", "Titel")
+        Dim editor As New frmTagEditor
+        Dim timer As New Windows.Forms.Timer With {.Interval = 50}
+        AddHandler timer.Tick, Sub()
+                                   timer.Stop()
+                                   editor.Controls.Find("txtArtist", True)(0).Text = "The Band"
+                                   CType(editor.Controls.Find("OK_Button", True)(0), Windows.Forms.Button).PerformClick()
+                               End Sub
+        timer.Start()
+        Assert.Equal(Windows.Forms.DialogResult.OK, editor.ShowDialog(Nothing, item))
+        Assert.Equal({"The Band", "Neues Album", "Titel"}, {item.Artist, item.Album, item.Title})
     End Sub
 
     <Fact>

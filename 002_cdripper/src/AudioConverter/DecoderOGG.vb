@@ -187,11 +187,13 @@ Partial Public Class DecoderOGG
     End Property
 
     Public Function Seek(ByVal seconds As Integer) As Boolean Implements AudioDecoder.Seek
-        ' Dropping the buffered data makes the next Read decode from the new point.
+        ' Dropping the buffered data makes the next Read decode from the new point, and the end
+        ' of the stream lies ahead again.
         If ov_time_seek(m_vf, seconds) = 0 Then 'Success
             m_intCurPos = seconds * 1000
             m_intBufferData = 0
             m_intPosInBuffer = 0
+            m_blnEOS = False
 
             Return True
         Else

@@ -285,8 +285,9 @@ Namespace AudioConverter
             ' input buffer size.
             ReadWAVData(m_btInput, m_intKeepInBuffer, m_intInputLen - m_intKeepInBuffer, intReadLen)
             ' intReadLen is reused. It goes in as part of the source length and comes back as the
-            ' bytes consumed. Passing the end flag marks this block as the last conversion.
-            ACMConvert(intReadLen + m_intKeepInBuffer, m_intOutputLen, intReadLen, intOutPos, m_blnEndOfStream)
+            ' bytes consumed. Passing the end flag marks this block as the last conversion; a
+            ' failed conversion fails the fill.
+            If Not ACMConvert(intReadLen + m_intKeepInBuffer, m_intOutputLen, intReadLen, intOutPos, m_blnEndOfStream) Then Return False
 
             If m_wfxOut.wBitsPerSample = 8 Then
                 ReDim m_sngOutput(intOutPos - 1)
@@ -351,8 +352,8 @@ Namespace AudioConverter
             Dim hdlACMOutput As GCHandle
 
             ' Output keeps the input rate and channels, but the bit depth is reduced to 8 or 16,
-            ' the only widths FillBuffer converts.
-            m_wfxOut = m_wfxIn
+            ' the only widths FillBuffer converts. It starts as a copy, so m_wfxIn stays as read.
+            m_wfxOut = Helpers.CreateWFX(m_wfxIn.nSamplesPerSec, m_wfxIn.nChannels, m_wfxIn.wBitsPerSample)
             With m_wfxOut
                 If .wBitsPerSample < 8 Then
                     .wBitsPerSample = 8
@@ -377,11 +378,12 @@ Namespace AudioConverter
                 If blnForce16Bit Then
                     Return False
                 Else
-                    ' Retry once with the other bit depth before giving up.
+                    ' Retry once with the other bit depth, its block align and byte rate made
+                    ' to match, before giving up.
                     If m_wfxOut.wBitsPerSample = 16 Then
-                        m_wfxOut.wBitsPerSample = 8
+                        m_wfxOut = Helpers.CreateWFX(m_wfxOut.nSamplesPerSec, m_wfxOut.nChannels, 8)
                     ElseIf m_wfxOut.wBitsPerSample = 8 Then
-                        m_wfxOut.wBitsPerSample = 16
+                        m_wfxOut = Helpers.CreateWFX(m_wfxOut.nSamplesPerSec, m_wfxOut.nChannels, 16)
                     End If
                     hdlACMInput = GCHandle.Alloc(m_wfxIn, GCHandleType.Pinned)
                     hdlACMOutput = GCHandle.Alloc(m_wfxOut, GCHandleType.Pinned)

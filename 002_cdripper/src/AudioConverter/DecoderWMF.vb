@@ -113,7 +113,7 @@ Public Class DecoderWMF
 
     Public ReadOnly Property CanSeek() As Boolean Implements AudioDecoder.CanSeek
         Get
-            Return True
+            Return m_blnSeekable
         End Get
     End Property
 
@@ -179,6 +179,7 @@ Public Class DecoderWMF
         End If
 
         If (Not GetOutputFormat()) Then
+            Call m_clsReader.Close()
             Return False
         End If
 
@@ -248,7 +249,8 @@ Public Class DecoderWMF
                                                            strName, shtAttributeByteLen, _
                                                            enDataType, 0, btData, intAttributeLen)
             Catch
-
+                ' An attribute that cannot be read is skipped.
+                Continue For
             End Try
 
             If (strName.IndexOf(ChrW(0)) > 0) Then
@@ -389,15 +391,13 @@ Public Class DecoderWMF
                             'Get the Media Type Structure
                             ReDim btType(0 To intTypeLen - 1)
 
-                            m_clsOutputProps.GetMediaType(btType, intTypeLen)
-
                             'Pin the byte array in memory
                             gchType = Runtime.InteropServices.GCHandle.Alloc(btType, Runtime.InteropServices.GCHandleType.Pinned)
-                            ' The array is pinned so its address stays fixed while the structure
-                            ' is read from it.
+                            m_clsOutputProps.GetMediaType(btType, intTypeLen)
+
+                            ' The array is pinned so its address stays fixed from the call that
+                            ' fills it until pbFormat, which points into it, has been read.
                             Runtime.InteropServices.Marshal.PtrToStructure(gchType.AddrOfPinnedObject(), mmtType)
-                            gchType.Free()
-                            gchType = Nothing
 
 
                             'Check, if we support this type of format
@@ -416,6 +416,8 @@ Public Class DecoderWMF
                                     blnOK = True
                                 End If
                             End If
+                            gchType.Free()
+                            gchType = Nothing
                         End If
                     End If
                 Next
@@ -501,9 +503,9 @@ Public Class DecoderWMF
     Public Function Seek(seconds As Integer) As Boolean Implements AudioDecoder.Seek
         Dim lngSeekPos As Long
 
-        ' For a nonzero duration the expression reduces to seconds × 10,000,000, in 100-nanosecond
-        ' units. For example, 5 seconds becomes 50,000,000.
-        lngSeekPos = CLng((m_lngDuration / 100) * ((seconds / (m_lngDuration / 1000)) * 100) * 10000)
+        ' Seconds × 10,000,000, in 100-nanosecond units, whatever the duration. For example, 5
+        ' seconds becomes 50,000,000.
+        lngSeekPos = CLng(seconds) * 10000000
 
         m_blnEOS = False
         ' The buffered samples belong to the old position, so they are discarded. The next Read

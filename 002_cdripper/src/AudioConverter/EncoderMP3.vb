@@ -320,10 +320,10 @@ Partial Public Class EncoderMP3
         outdata_handle = System.Runtime.InteropServices.GCHandle.Alloc(l_bytarrBuffer, System.Runtime.InteropServices.GCHandleType.Pinned)
 
         For i = 0 To buffer_len - 1
-            ' Maps the -1.0..1.0 float range onto 16-bit. Input must stay in that range, because
-            ' CShort raises OverflowException past the Int16 limits. Example: 0.5 * 32767 =
-            ' 16383.5, which rounds to 16384.
-            l_larrinput_buffer(i) = CShort(buffer_samples(i) * 32767.0)
+            ' Maps the -1.0..1.0 float range onto 16-bit; input outside it is clipped, so CShort
+            ' never overflows with the buffer pinned. Example: 0.5 * 32767 = 16383.5, which rounds
+            ' to 16384.
+            l_larrinput_buffer(i) = CShort(Math.Max(-1.0F, Math.Min(1.0F, buffer_samples(i))) * 32767.0)
         Next
 
 

@@ -155,7 +155,8 @@ Public Class EncoderOGG
         If samplerate < 1 Then Return False
         If output = "" Then Return False
 
-        ' Every failure path below closes this stream again before returning False.
+        ' Every failure path below closes this stream again and forgets it before returning
+        ' False, so a later Close or Init does not clear the freed native state.
         m_FileOut = New FileStream(output, FileMode.Create)
 
         Dim og As IntPtr, op As IntPtr, comments As IntPtr
@@ -190,6 +191,7 @@ Public Class EncoderOGG
 
         If res < 0 Then
             m_FileOut.Close()
+            m_FileOut = Nothing
             FreeStructs()
 
             Marshal.FreeHGlobal(og)
@@ -218,6 +220,7 @@ Public Class EncoderOGG
         If res <> 0 Then
 
             m_FileOut.Close()
+            m_FileOut = Nothing
             FreeStructs()
 
             Marshal.FreeHGlobal(og)
@@ -231,6 +234,7 @@ Public Class EncoderOGG
         If res <> 0 Then
 
             m_FileOut.Close()
+            m_FileOut = Nothing
             FreeStructs()
 
             Marshal.FreeHGlobal(og)
@@ -248,6 +252,7 @@ Public Class EncoderOGG
         res = WinAPI_Vorbis.ogg_stream_init(m_os, nr)
         If res <> 0 Then
             m_FileOut.Close()
+            m_FileOut = Nothing
             FreeStructs()
 
             Marshal.FreeHGlobal(og)
@@ -267,6 +272,7 @@ Public Class EncoderOGG
         ' Flushing puts the header packets on their own pages ahead of the first audio page.
         If Not WriteStream(True) Then
             m_FileOut.Close()
+            m_FileOut = Nothing
             FreeStructs()
 
             Marshal.FreeHGlobal(og)

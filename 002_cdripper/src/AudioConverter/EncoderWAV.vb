@@ -81,6 +81,7 @@ Public Class EncoderWAV
 
         m_FileOut.Close()
         m_FileOut = Nothing
+        Return True
     End Function
 
     Public Property ConfigString() As String Implements AudioEncoder.ConfigString
@@ -99,9 +100,9 @@ Public Class EncoderWAV
         Dim i As Integer
 
         For u = 0 To buffer_len - 1
-            ' Scales -1..1 to 16 bits: 1.0 gives 32767 and -1.0 gives -32767. A value far enough
-            ' outside that range overflows CShort and throws.
-            y = CShort(buffer_samples(u) * 32767)
+            ' Scales -1..1 to 16 bits: 1.0 gives 32767 and -1.0 gives -32767. A value outside that
+            ' range is clipped to it.
+            y = CShort(Math.Max(-1.0F, Math.Min(1.0F, buffer_samples(u))) * 32767)
 
             ' Low byte first, since WAV PCM is little-endian.
             pcmdata(i + 0) = (y >> 0) And 255

@@ -124,17 +124,21 @@ Partial Public Class EncoderWMA
             If pMediaProps Is Nothing Then
                 Return 1
             Else
-                ' SetMediaType takes bytes, so the media type header is copied into a byte array
-                ' of the structure's size through a pinned handle.
-                Dim ar(0 To System.Runtime.InteropServices.Marshal.SizeOf(mt) - 1) As Byte
+                ' SetMediaType takes bytes: the chosen format's whole media type, its format block
+                ' included, stays pinned from the call that fills it until it is set, so its
+                ' pbFormat still points into it.
+                Dim intLen As Integer
+                CType(pStreamConfig, WinAPI_WMF.IWMMediaProps).GetMediaType(Nothing, intLen)
+                Dim ar(0 To intLen - 1) As Byte
                 Dim intHandle As System.Runtime.InteropServices.GCHandle = System.Runtime.InteropServices.GCHandle.Alloc(ar, Runtime.InteropServices.GCHandleType.Pinned)
-                System.Runtime.InteropServices.Marshal.StructureToPtr(mt, intHandle.AddrOfPinnedObject(), False)
-                intHandle.Free()
+                CType(pStreamConfig, WinAPI_WMF.IWMMediaProps).GetMediaType(ar, intLen)
 
                 Try
                     pMediaProps.SetMediaType(ar)
                 Catch ex2
                     Return 1
+                Finally
+                    intHandle.Free()
                 End Try
 
                 pVault = TryCast(pStream, WinAPI_WMF.IWMPropertyVault)
@@ -227,7 +231,7 @@ Partial Public Class EncoderWMA
             Try
                 ' The pass count goes in the low byte of the four-byte value.
                 pbPass(0) = dwVBRPasses
-                pCodecInfo3.SetCodecEnumerationSetting(guidCodecType, dwCodecIndex, "_VBRENABLED", WinAPI_WMF.WMT_ATTR_DATATYPE.WMT_TYPE_DWORD, pbPass, 4)
+                pCodecInfo3.SetCodecEnumerationSetting(guidCodecType, dwCodecIndex, WinAPI_WMF.g_wszNumPasses, WinAPI_WMF.WMT_ATTR_DATATYPE.WMT_TYPE_DWORD, pbPass, 4)
             Catch ex2
                 Return 1
             End Try
@@ -245,13 +249,13 @@ Partial Public Class EncoderWMA
     ''' </summary>
     Public Function SelectFormat(ByVal codec As Integer, ByVal codec_format As Integer) As Boolean
         'Check parameters passed
-        If codec < 0 Or codec > Me.CodecCount Then
+        If codec < 0 Or codec >= Me.CodecCount Then
             Return False
         End If
         If Me.CodecFormatCount(codec) = 0 Then
             Return False
         End If
-        If codec_format < 0 Or codec_format > Me.CodecFormatCount(codec) Then
+        If codec_format < 0 Or codec_format >= Me.CodecFormatCount(codec) Then
             Return False
         End If
 
@@ -435,11 +439,12 @@ Partial Public Class EncoderWMA
 
             ppInputProps.GetMediaType(Nothing, intLen)
             ReDim pbData(intLen - 1)
+            ' Pinned from the call that fills it until its pbFormat, which points into it, has
+            ' been read and the bytes set.
+            Dim intHandle As System.Runtime.InteropServices.GCHandle = System.Runtime.InteropServices.GCHandle.Alloc(pbData, Runtime.InteropServices.GCHandleType.Pinned)
             ppInputProps.GetMediaType(pbData, intLen)
 
-            Dim intHandle As System.Runtime.InteropServices.GCHandle = System.Runtime.InteropServices.GCHandle.Alloc(pbData, Runtime.InteropServices.GCHandleType.Pinned)
             System.Runtime.InteropServices.Marshal.PtrToStructure(intHandle.AddrOfPinnedObject(), mt)
-            intHandle.Free()
 
             ' Only an input format of this subtype is read as WaveFormatEx. It is accepted only
             ' when its rate, channel count and 16 bits match what Encode supplies.
@@ -449,6 +454,7 @@ Partial Public Class EncoderWMA
                     If wfx.nChannels = intChannels Then
                         If wfx.wBitsPerSample = 16 Then
                             ppInputProps.SetMediaType(pbData)
+                            intHandle.Free()
                             'Add stream to writer object
                             m_clsWriter.SetInputProps(0, ppInputProps)
 
@@ -484,6 +490,7 @@ Partial Public Class EncoderWMA
                     End If
                 End If
             End If
+            If intHandle.IsAllocated Then intHandle.Free()
         Next
 
         Return False

@@ -203,7 +203,7 @@ Public Module WinAPI_WMF
         ''' later GetCodecFormatCount and GetCodecFormat calls list for that codec.
         ''' </summary>
         Function SetCodecEnumerationSetting(<MarshalAs(UnmanagedType.LPStruct)> ByVal guidType As Guid, ByVal dwCodecIndex As Int32, <MarshalAs(UnmanagedType.LPWStr)> ByVal pszName As String, ByVal ThisType As WMT_ATTR_DATATYPE, <MarshalAs(UnmanagedType.LPArray)> ByVal pValue As Byte(), ByVal dwSize As Int32) As Int32
-        Function GetCodecEnumerationSetting(<[In](), MarshalAs(UnmanagedType.LPStruct)> ByVal guidType As Guid, <[In]()> ByVal dwCodecIndex As Int32, <[In](), MarshalAs(UnmanagedType.LPWStr)> ByVal pszName As String, <Out()> ByVal pTye As WMT_ATTR_DATATYPE, <Out(), MarshalAs(UnmanagedType.LPArray)> ByVal pValue As Byte(), <[In](), Out()> ByRef pdwSize As Int32) As Int32
+        Function GetCodecEnumerationSetting(<[In](), MarshalAs(UnmanagedType.LPStruct)> ByVal guidType As Guid, <[In]()> ByVal dwCodecIndex As Int32, <[In](), MarshalAs(UnmanagedType.LPWStr)> ByVal pszName As String, <Out()> ByRef pTye As WMT_ATTR_DATATYPE, <Out(), MarshalAs(UnmanagedType.LPArray)> ByVal pValue As Byte(), <[In](), Out()> ByRef pdwSize As Int32) As Int32
 
     End Interface
 
@@ -216,8 +216,8 @@ Public Module WinAPI_WMF
         InterfaceType(ComInterfaceType.InterfaceIsIUnknown), ComVisibleAttribute(True)> _
     Public Interface IWMHeaderInfo
         Function GetAttributeCount(<[In]()> ByVal wStreamNum As Int16, <Out()> ByRef pcAttributes As Int16) As Int32
-        Function GetAttributeByIndex(<[In]()> ByVal wIndex As Int16, <[In](), Out()> ByRef pwStreamNum As Int16, <Out(), MarshalAs(UnmanagedType.LPWStr)> ByVal pwszName As String, <[In](), Out()> ByRef pcchNameLen As Int16, <Out()> ByRef pType As WMT_ATTR_DATATYPE, <Out(), MarshalAs(UnmanagedType.LPArray)> ByVal pValue As Byte(), <[In](), Out()> ByVal pcbLength As Int16) As Int32
-        Function GetAttributeByName(<[In](), Out()> ByRef pwStreamNum As Int16, <Out()> ByRef pType As WMT_ATTR_DATATYPE, <Out(), MarshalAs(UnmanagedType.LPArray)> ByVal pValue As Byte(), <[In](), Out()> ByRef pcbLength As Int16) As Int32
+        Function GetAttributeByIndex(<[In]()> ByVal wIndex As Int16, <[In](), Out()> ByRef pwStreamNum As Int16, <Out(), MarshalAs(UnmanagedType.LPWStr)> ByVal pwszName As String, <[In](), Out()> ByRef pcchNameLen As Int16, <Out()> ByRef pType As WMT_ATTR_DATATYPE, <Out(), MarshalAs(UnmanagedType.LPArray)> ByVal pValue As Byte(), <[In](), Out()> ByRef pcbLength As Int16) As Int32
+        Function GetAttributeByName(<[In](), Out()> ByRef pwStreamNum As Int16, <[In](), MarshalAs(UnmanagedType.LPWStr)> ByVal pszName As String, <Out()> ByRef pType As WMT_ATTR_DATATYPE, <Out(), MarshalAs(UnmanagedType.LPArray)> ByVal pValue As Byte(), <[In](), Out()> ByRef pcbLength As Int16) As Int32
         ''' <summary>
         ''' cbLength counts bytes, including the terminating null of a string value. A value longer
         ''' than 32767 bytes cannot be described by this parameter.
@@ -245,8 +245,8 @@ Public Module WinAPI_WMF
        InterfaceType(ComInterfaceType.InterfaceIsIUnknown), ComVisibleAttribute(True)> _
     Public Interface IWMHeaderInfo2
         Function GetAttributeCount(<[In]()> ByVal wStreamNum As Int16, <Out()> ByRef pcAttributes As Int16) As Int32
-        Function GetAttributeByIndex(<[In]()> ByVal wIndex As Int16, <[In](), Out()> ByRef pwStreamNum As Int16, <Out(), MarshalAs(UnmanagedType.LPWStr)> ByVal pwszName As String, <[In](), Out()> ByRef pcchNameLen As Int16, <Out()> ByRef pType As WMT_ATTR_DATATYPE, <Out(), MarshalAs(UnmanagedType.LPArray)> ByVal pValue As Byte(), <[In](), Out()> ByVal pcbLength As Int16) As Int32
-        Function GetAttributeByName(<[In](), Out()> ByRef pwStreamNum As Int16, <Out()> ByRef pType As WMT_ATTR_DATATYPE, <Out(), MarshalAs(UnmanagedType.LPArray)> ByVal pValue As Byte(), <[In](), Out()> ByRef pcbLength As Int16) As Int32
+        Function GetAttributeByIndex(<[In]()> ByVal wIndex As Int16, <[In](), Out()> ByRef pwStreamNum As Int16, <Out(), MarshalAs(UnmanagedType.LPWStr)> ByVal pwszName As String, <[In](), Out()> ByRef pcchNameLen As Int16, <Out()> ByRef pType As WMT_ATTR_DATATYPE, <Out(), MarshalAs(UnmanagedType.LPArray)> ByVal pValue As Byte(), <[In](), Out()> ByRef pcbLength As Int16) As Int32
+        Function GetAttributeByName(<[In](), Out()> ByRef pwStreamNum As Int16, <[In](), MarshalAs(UnmanagedType.LPWStr)> ByVal pszName As String, <Out()> ByRef pType As WMT_ATTR_DATATYPE, <Out(), MarshalAs(UnmanagedType.LPArray)> ByVal pValue As Byte(), <[In](), Out()> ByRef pcbLength As Int16) As Int32
         Function SetAttribute(<[In]()> ByVal wStreamNum As Int16, <[In](), MarshalAs(UnmanagedType.LPWStr)> ByVal pszName As String, <[In]()> ByVal Type As WMT_ATTR_DATATYPE, <[In](), MarshalAs(UnmanagedType.LPArray)> ByVal pValue As Byte(), <[In]()> ByVal cbLength As Int16) As Int32
         Function GetMarkerCount(<Out()> ByRef pcMarkers As Int16) As Int32
         Function GetMarker(<[In]()> ByVal wIndex As Int16, <Out(), MarshalAs(UnmanagedType.LPWStr)> ByVal pwszMarkerName As String, <[In](), Out()> ByRef pcchMarkerNameLen As Int16, <Out()> ByRef pcnsMarkerTime As Long) As Int32
@@ -269,8 +269,8 @@ Public Module WinAPI_WMF
        InterfaceType(ComInterfaceType.InterfaceIsIUnknown), ComVisibleAttribute(True)> _
     Public Interface IWMHeaderInfo3
         Function GetAttributeCount(<[In]()> ByVal wStreamNum As Int16, <Out()> ByRef pcAttributes As Int16) As Int32
-        Function GetAttributeByIndex(<[In]()> ByVal wIndex As Int16, <[In](), Out()> ByRef pwStreamNum As Int16, <Out(), MarshalAs(UnmanagedType.LPWStr)> ByVal pwszName As String, <[In](), Out()> ByRef pcchNameLen As Int16, <Out()> ByRef pType As WMT_ATTR_DATATYPE, <Out(), MarshalAs(UnmanagedType.LPArray)> ByVal pValue As Byte(), <[In](), Out()> ByVal pcbLength As Int16) As Int32
-        Function GetAttributeByName(<[In](), Out()> ByRef pwStreamNum As Int16, <Out()> ByRef pType As WMT_ATTR_DATATYPE, <Out(), MarshalAs(UnmanagedType.LPArray)> ByVal pValue As Byte(), <[In](), Out()> ByRef pcbLength As Int16) As Int32
+        Function GetAttributeByIndex(<[In]()> ByVal wIndex As Int16, <[In](), Out()> ByRef pwStreamNum As Int16, <Out(), MarshalAs(UnmanagedType.LPWStr)> ByVal pwszName As String, <[In](), Out()> ByRef pcchNameLen As Int16, <Out()> ByRef pType As WMT_ATTR_DATATYPE, <Out(), MarshalAs(UnmanagedType.LPArray)> ByVal pValue As Byte(), <[In](), Out()> ByRef pcbLength As Int16) As Int32
+        Function GetAttributeByName(<[In](), Out()> ByRef pwStreamNum As Int16, <[In](), MarshalAs(UnmanagedType.LPWStr)> ByVal pszName As String, <Out()> ByRef pType As WMT_ATTR_DATATYPE, <Out(), MarshalAs(UnmanagedType.LPArray)> ByVal pValue As Byte(), <[In](), Out()> ByRef pcbLength As Int16) As Int32
         Function SetAttribute(<[In]()> ByVal wStreamNum As Int16, <[In](), MarshalAs(UnmanagedType.LPWStr)> ByVal pszName As String, <[In]()> ByVal Type As WMT_ATTR_DATATYPE, <[In](), MarshalAs(UnmanagedType.LPArray)> ByVal pValue As Byte(), <[In]()> ByVal cbLength As Int16) As Int32
         Function GetMarkerCount(<Out()> ByRef pcMarkers As Int16) As Int32
         Function GetMarker(<[In]()> ByVal wIndex As Int16, <Out(), MarshalAs(UnmanagedType.LPWStr)> ByVal pwszMarkerName As String, <[In](), Out()> ByRef pcchMarkerNameLen As Int16, <Out()> ByRef pcnsMarkerTime As Long) As Int32
@@ -640,7 +640,7 @@ Public Module WinAPI_WMF
         Function SetLiveSource(<[In](), MarshalAs(UnmanagedType.Bool)> ByVal fIsLiveSource As Boolean) As Int32
         Function IsRealTime(<Out(), MarshalAs(UnmanagedType.Bool)> ByRef pfRealTime As Boolean) As Int32
         Function GetWriteTime(<Out()> ByRef pcnsCurrentTime As Long) As Int32
-        Function GetStatistics(<[In]()> ByVal wStreamNum As Int16, <Out()> ByRef pStats As WM_WRITER_STATISTICS) As Int32
+        Function GetStatistics(<[In]()> ByVal wStreamNum As Int16, <Out()> ByVal pStats As WM_WRITER_STATISTICS) As Int32
         ''' <summary>
         ''' The window is in milliseconds.
         ''' </summary>
@@ -653,7 +653,6 @@ Public Module WinAPI_WMF
     ''' must not change.
     ''' </summary>
     <Runtime.InteropServices.ComVisibleAttribute(True)> _
-    <ComImportAttribute()> _
     <StructLayout(LayoutKind.Sequential)> _
     Public Class WM_WRITER_STATISTICS
         ''' <summary>
@@ -669,6 +668,9 @@ Public Module WinAPI_WMF
         Public dwCurrentBitrate As Int32
         Public dwAverageBitrate As Int32
         Public dwExpectedBitrate As Int32
+        Public dwCurrentSampleRate As Int32
+        Public dwAverageSampleRate As Int32
+        Public dwExpectedSampleRate As Int32
     End Class
 
     ' Codec Profiles for use with profile manager
