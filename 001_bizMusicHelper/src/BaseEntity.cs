@@ -60,7 +60,6 @@ namespace bizMusicHelper
 							{
 								if(tableRow[property.Name].GetType().Name.ToLower()!="bool")
 								{
-									boolFlag=false;
 									if(bool.TryParse(tableRow[property.Name].ToString(), out boolFlag))
 									{
 										property.SetValue(this, boolFlag, null);

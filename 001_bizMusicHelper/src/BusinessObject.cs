@@ -12,7 +12,7 @@ namespace bizMusicHelper
 		/// CodeBase is a file URI, so the directory begins with "file:\" after GetDirectoryName;
 		/// the database file is expected beside the assembly.
 		/// </summary>
-		private string ConnectionStringKey = "Data Source=" 
+		private string ConnectionString = "Data Source=" 
 			+ Path.GetDirectoryName(Assembly.GetExecutingAssembly().GetName().CodeBase) 
 			+ @"\MusicHelper.sdf;Persist Security Info=False;";
 		
@@ -35,16 +35,15 @@ namespace bizMusicHelper
 		/// </summary>
 		public SqlCeParameter[] CreateParameterArray(int count)
 		{
-			SqlCeParameter[] array=new SqlCeParameter[count];
-			return array;
+			return new SqlCeParameter[count];
 		}
 		public void ExecNonQuery(string commandText, SqlCeParameter[] parameters)
 		{
 			// Removing \bin\Debug points a debug build at the project folder's database; removing
 			// the URI prefix leaves a plain path.
-			string connectionKey=ConnectionStringKey.Replace(@"\bin\Debug","");
-			connectionKey=connectionKey.Replace(@"file:\","");
-			SqlCeConnection cn=new SqlCeConnection(connectionKey);
+			string connectionString=ConnectionString.Replace(@"\bin\Debug","");
+			connectionString=connectionString.Replace(@"file:\","");
+			SqlCeConnection cn=new SqlCeConnection(connectionString);
 			SqlCeCommand cmd=new SqlCeCommand(commandText, cn);
 			if(parameters !=null)
 			{
@@ -68,9 +67,9 @@ namespace bizMusicHelper
 		}
 		public DataTable GetDataSet(string commandText, SqlCeParameter[] parameters)
 		{
-			string connectionKey=ConnectionStringKey.Replace(@"\bin\Debug","");
-			connectionKey=connectionKey.Replace(@"file:\","");
-			SqlCeConnection cn=new SqlCeConnection(connectionKey);
+			string connectionString=ConnectionString.Replace(@"\bin\Debug","");
+			connectionString=connectionString.Replace(@"file:\","");
+			SqlCeConnection cn=new SqlCeConnection(connectionString);
 			SqlCeCommand cmd=new SqlCeCommand(commandText, cn);
 			if(parameters !=null)
 			{

@@ -181,7 +181,7 @@ namespace bizMusicHelper
 			parameters[0] = new SqlCeParameter("@tmsRowID", tmsRowID);
 			parameters[1] = new SqlCeParameter("@trackTitle", trackTitle);
 			string commandText="";
-			string traRowID=Guid.NewGuid().ToString();;
+			string traRowID=Guid.NewGuid().ToString();
 			commandText="SELECT traRowID"
 				+ " FROM Track "
 				+ " WHERE tratmsRowID = @tmsRowID"
@@ -242,7 +242,7 @@ namespace bizMusicHelper
 				DataRow dr=dt.Rows[0];
 				result=dr["tmsRowID"].ToString();
 			}else{
-				result=Guid.NewGuid().ToString();;
+				result=Guid.NewGuid().ToString();
 				parameters = CreateParameterArray(4);
 				parameters[0] = new SqlCeParameter("@tmsRowID", result);
 				parameters[1] = new SqlCeParameter("@tmsTitle", title);
@@ -273,7 +273,7 @@ namespace bizMusicHelper
 				DataRow dr=dt.Rows[0];
 				result=dr["artRowID"].ToString();
 			}else{
-				result=Guid.NewGuid().ToString();;
+				result=Guid.NewGuid().ToString();
 				parameters = CreateParameterArray(2);
 				parameters[0] = new SqlCeParameter("@artRowID", result);
 				parameters[1] = new SqlCeParameter("@artDescription", artist);
@@ -317,7 +317,6 @@ namespace bizMusicHelper
 		/// <summary>InsertLesson</summary>
 		public void InsertLesson(LessonEntity entity)
 		{
-			string lesRowID=Guid.NewGuid().ToString();
 			SqlCeParameter[] parameters = CreateParameterArray(8);
 			parameters[0] = new SqlCeParameter("@lestraRowID", entity.lestraRowID);
 			parameters[1] = new SqlCeParameter("@lesDescription", entity.lesDescription);
