@@ -34,25 +34,25 @@ namespace MusicHelper
             string errorMsg = ((Exception)e.ExceptionObject).Message;
 
             //Suppress the remote network error
-            bool SupressMessage = false;
+            bool SuppressMessage = false;
             // Matching is on message text: this test accepts the phrase anywhere, the others need
             // the whole message equal.
             if (errorMsg.IndexOf("The remote name could not be resolved") >= 0)
             {
-                SupressMessage = true;
+                SuppressMessage = true;
             //Suppress the Handle Was Created On Another Thread Error
             }
             else if (errorMsg == "Invoke or BeginInvoke cannot be called on a control until the window handle has been created.")
             {   
-                SupressMessage=true;
+                SuppressMessage=true;
             //Suppress the dictionary already added Error
             }
             else if (errorMsg == "Item has already been added. Key in dictionary: 'System.Object'  Key being added: 'System.Object'")
             {
-                SupressMessage = true;
+                SuppressMessage = true;
             }
 
-            if (!SupressMessage)
+            if (!SuppressMessage)
             {
                 string errorMsgDetailed = ExceptionHandling.GetFullExceptionInfo((Exception)e.ExceptionObject); 
                 frmErrorHandler err = new frmErrorHandler(errorMsg, errorMsgDetailed);
@@ -70,18 +70,18 @@ namespace MusicHelper
             string errorMsg = e.Exception.Message;
 
             //Suppress the remote network error
-            bool SupressMessage = false;
+            bool SuppressMessage = false;
             if (errorMsg.IndexOf("The remote name could not be resolved") >= 0)
             {
-                SupressMessage = true;
+                SuppressMessage = true;
             //Suppress the Handle Was Created On Another Thread Error
             }
             else if (errorMsg == "Invoke or BeginInvoke cannot be called on a control until the window handle has been created.")
             {
-                SupressMessage = true;
+                SuppressMessage = true;
             }
 
-            if (!SupressMessage)
+            if (!SuppressMessage)
             {
                 string errorMsgDetailed = ExceptionHandling.GetFullExceptionInfo(e.Exception);
                 frmErrorHandler err = new frmErrorHandler(errorMsg, errorMsgDetailed);

@@ -69,7 +69,7 @@ namespace MusicHelper
         private void frmLesson_Load(object sender, EventArgs e)
         {
             // No track is focused at first load, so New Lesson starts disabled.
-            this.btnNewLesson.Enabled = ((selectedTrack != null));
+            this.btnNewLesson.Enabled = selectedTrack != null;
             // The lesson control is created once in Update mode and hosted in the details group.
             // It is refilled for each focused grid row.
             this.Lesson.trackEntity = trackEntity;
@@ -174,7 +174,7 @@ namespace MusicHelper
                 selectedTrack = null;
                 trackEntity = null;
             }
-            this.btnNewLesson.Enabled = ((selectedTrack != null));
+            this.btnNewLesson.Enabled = selectedTrack != null;
         }
 
         private void GetSelectedTrack(object traRowID)
@@ -290,7 +290,6 @@ namespace MusicHelper
             if (e.Button == MouseButtons.Right && Control.ModifierKeys == Keys.None &&
                         tree.State == DevExpress.XtraTreeList.TreeListState.Regular)
             {
-                Point point = tree.PointToClient(Control.MousePosition);
                 DevExpress.XtraTreeList.TreeListHitInfo info = tree.CalcHitInfo(new Point(e.X, e.Y));
                 if (info.HitInfoType == DevExpress.XtraTreeList.HitInfoType.Cell)
                 {
