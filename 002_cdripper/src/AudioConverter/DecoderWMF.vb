@@ -169,9 +169,7 @@ Public Class DecoderWMF
 
         Dim intRes As Integer
 
-        Dim intPassword As New IntPtr(0)
-
-        intRes = WinAPI_WMF.WMCreateSyncReader(intPassword, WinAPI_WMF.WMT_RIGHTS.WMT_RIGHT_PLAYBACK, m_clsReader)
+        intRes = WinAPI_WMF.WMCreateSyncReader(IntPtr.Zero, WinAPI_WMF.WMT_RIGHTS.WMT_RIGHT_PLAYBACK, m_clsReader)
         If intRes <> 0 Then Return False
 
         If (m_clsReader.Open(strSource) <> 0) Then
@@ -402,8 +400,8 @@ Public Class DecoderWMF
 
                             'Check, if we support this type of format
                             'We want PCM audio
-                            If (mmtType.majortype = New Guid("73647561-0000-0010-8000-00AA00389B71") _
-                                AndAlso mmtType.subtype = New Guid("00000001-0000-0010-8000-00AA00389B71")) Then
+                            If (mmtType.majortype = New Guid(WinAPI_WMF.WMMEDIATYPE_Audio) _
+                                AndAlso mmtType.subtype = New Guid(WinAPI_WMF.WMMEDIASUBTYPE_PCM)) Then
                                 'Yes, convert Pointer to WaveFormatEx
                                 Runtime.InteropServices.Marshal.PtrToStructure(mmtType.pbFormat, m_wfxOut)
 

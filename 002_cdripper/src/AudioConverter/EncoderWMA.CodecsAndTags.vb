@@ -2,7 +2,7 @@ Namespace AudioConverter
 Partial Public Class EncoderWMA
     Private Function GetCodecsCount() As Integer
         Dim pdwCodecInfoCount As Integer 'Returned number of codecs
-        Dim guidType As New Guid("73647561-0000-0010-8000-00AA00389B71")
+        Dim guidType As New Guid(WinAPI_WMF.WMMEDIATYPE_Audio)
 
         ' A failed count is reported as zero codecs, so callers cannot tell an error from an empty
         ' list.
@@ -17,7 +17,7 @@ Partial Public Class EncoderWMA
     Private Function GetCodecName(ByVal Index As Integer) As String
         Dim dwLen As Integer 'Length of codec name
         Dim strRet As String 'Returned codec name
-        Dim guidType As New Guid("73647561-0000-0010-8000-00AA00389B71") 'Codec type
+        Dim guidType As New Guid(WinAPI_WMF.WMMEDIATYPE_Audio) 'Codec type
 
         ' The name is read into a fixed 255-character buffer and cut at the first null character.
         strRet = Space(255)
@@ -32,7 +32,7 @@ Partial Public Class EncoderWMA
         Dim len As Integer
         Dim pCodecFormat As WinAPI_WMF.IWMStreamConfig = Nothing
         Dim name As String
-        Dim guidType As New Guid("73647561-0000-0010-8000-00AA00389B71") 'Codec type
+        Dim guidType As New Guid(WinAPI_WMF.WMMEDIATYPE_Audio) 'Codec type
 
         ' The first call, with no buffer, only returns the length in characters; the second call
         ' fills a string of that length.
@@ -46,7 +46,7 @@ Partial Public Class EncoderWMA
 
     Private Function GetCodecFormatCount(ByVal Index As Integer) As Integer
         Dim intNumFormats As Integer 'Returned number of codecs
-        Dim guidType As New Guid("73647561-0000-0010-8000-00AA00389B71") 'Codec type
+        Dim guidType As New Guid(WinAPI_WMF.WMMEDIATYPE_Audio) 'Codec type
 
         If m_clsCodecInfo3 Is Nothing OrElse Not m_clsCodecInfo3.GetCodecFormatCount(guidType, Index, intNumFormats) = 0 Then
             'Error or no codecs found

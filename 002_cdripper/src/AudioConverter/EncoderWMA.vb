@@ -46,7 +46,7 @@ Partial Public Class EncoderWMA
         End Get
         Set(ByVal value As Boolean)
             Dim n As Integer
-            Dim guidType As New Guid("73647561-0000-0010-8000-00AA00389B71")
+            Dim guidType As New Guid(WinAPI_WMF.WMMEDIATYPE_Audio)
 
             m_blnVBR = value
 
@@ -106,8 +106,8 @@ Partial Public Class EncoderWMA
 
         ' The stream is created for the profile but not added to it; the caller sets the stream
         ' number and adds it.
-        pProfile.CreateNewStream(New Guid("73647561-0000-0010-8000-00AA00389B71"), pStream)
-        If Me.CreateMediatypeForFormatVBR(mt, pCodecInfo3, pStreamConfig, New Guid("73647561-0000-0010-8000-00AA00389B71"), dwCodecIndex, dwFormatIndex, fIsVBR, dwNumberOfPasses) <> 0 = True Then
+        pProfile.CreateNewStream(New Guid(WinAPI_WMF.WMMEDIATYPE_Audio), pStream)
+        If Me.CreateMediatypeForFormatVBR(mt, pCodecInfo3, pStreamConfig, New Guid(WinAPI_WMF.WMMEDIATYPE_Audio), dwCodecIndex, dwFormatIndex, fIsVBR, dwNumberOfPasses) <> 0 Then
             Return 1
         Else
             'Set media props
@@ -148,7 +148,7 @@ Partial Public Class EncoderWMA
                     Try
                         ' WMT_TYPE_BOOL takes four bytes. CInt(True) is -1, so Math.Abs gives 1,
                         ' and False gives 0.
-                        pVault.SetProperty("_VBRENABLED", WinAPI_WMF.WMT_ATTR_DATATYPE.WMT_TYPE_BOOL, New Byte() {Math.Abs(CInt(fIsVBR)), 0, 0, 0}, 4)
+                        pVault.SetProperty(WinAPI_WMF.g_wszVBREnabled, WinAPI_WMF.WMT_ATTR_DATATYPE.WMT_TYPE_BOOL, New Byte() {Math.Abs(CInt(fIsVBR)), 0, 0, 0}, 4)
                     Catch ex3
                         Return 1
                     End Try
@@ -164,12 +164,9 @@ Partial Public Class EncoderWMA
     ''' Set VBR settings
     ''' </summary>
     Private Function CreateMediatypeForFormatVBR(ByRef ppmtDestination As WinAPI_WMF.WMMediaType, ByVal pCodecInfo3 As WinAPI_WMF.IWMCodecInfo3, ByRef ppFormatConfig As WinAPI_WMF.IWMStreamConfig, ByVal guidCodecType As Guid, ByVal dwCodecIndex As Integer, ByVal dwFormatIndex As Integer, ByVal fIsVBR As Boolean, ByVal dwVBRPasses As Integer) As Integer
-        Dim pFormatConfig As WinAPI_WMF.IWMStreamConfig = Nothing
-        Dim pMediaProps As WinAPI_WMF.IWMMediaProps = Nothing
-
         ' VBR enumeration is set on the codec before its format is fetched, because the setting
         ' changes what the codec enumerates.
-        If Me.SetCodecVBRSettings(CType(pCodecInfo3, WinAPI_WMF.IWMCodecInfo3), CType(guidCodecType, Guid), dwCodecIndex, fIsVBR, dwVBRPasses) <> 0 = True Then
+        If Me.SetCodecVBRSettings(pCodecInfo3, guidCodecType, dwCodecIndex, fIsVBR, dwVBRPasses) <> 0 Then
             Return 1
         Else
             If Me.CreateMediatypeForFormat(ppmtDestination, pCodecInfo3, ppFormatConfig, guidCodecType, dwCodecIndex, dwFormatIndex) <> 0 Then
@@ -185,7 +182,6 @@ Partial Public Class EncoderWMA
     Private Function CreateMediatypeForFormat(ByRef ppmtDestination As WinAPI_WMF.WMMediaType, ByVal pCodecInfo3 As WinAPI_WMF.IWMCodecInfo3, ByRef ppFormatConfig As WinAPI_WMF.IWMStreamConfig, ByVal guidCodecType As Guid, ByVal dwCodecIndex As Integer, ByVal dwFormatIndex As Integer) As Integer
         ' Copies the format's media type header into ppmtDestination and returns the format's
         ' stream configuration. Always returns 0; failures surface as exceptions.
-        Dim pProfileManager As WinAPI_WMF.IWMProfileManager = Nothing
         Dim pFormatConfig As WinAPI_WMF.IWMStreamConfig = Nothing
         Dim pMediaProps As WinAPI_WMF.IWMMediaProps = Nothing
         Dim dwMediaTypeSize As Integer
@@ -219,7 +215,7 @@ Partial Public Class EncoderWMA
 
         Try
             pbPass(0) = Math.Abs(CInt(fIsVBR))
-            pCodecInfo3.SetCodecEnumerationSetting(guidCodecType, dwCodecIndex, "_VBRENABLED", WinAPI_WMF.WMT_ATTR_DATATYPE.WMT_TYPE_BOOL, pbPass, 4)
+            pCodecInfo3.SetCodecEnumerationSetting(guidCodecType, dwCodecIndex, WinAPI_WMF.g_wszVBREnabled, WinAPI_WMF.WMT_ATTR_DATATYPE.WMT_TYPE_BOOL, pbPass, 4)
         Catch ex1
             If fIsVBR = False Then
                 Return 0
@@ -321,15 +317,13 @@ Partial Public Class EncoderWMA
     ''' False the writer may already exist.
     ''' </summary>
     Public Function Init(ByVal intSamplerate As Integer, ByVal intChannels As Short, ByVal strFile As String, ByVal lstTags As System.Collections.Generic.List(Of TagItem)) As Boolean Implements AudioEncoder.Init
-        Dim ppProfile As WinAPI_WMF.IWMProfile = Nothing
         Dim pbData() As Byte
         Dim intLen As Integer
         Dim ppInputProps As WinAPI_WMF.IWMInputMediaProps = Nothing
         Dim pMediaProps As WinAPI_WMF.IWMMediaProps = Nothing
-        Dim pPropVault As WinAPI_WMF.IWMPropertyVault = Nothing
         Dim intBitrate, intCurValue, intCurStreamConfig, intNumInputs, i, j As Integer
         Dim mt As New WinAPI_WMF.WMMediaType
-        Dim gdSysamp As New Guid("73647561-0000-0010-8000-00AA00389B71")
+        Dim guidType As New Guid(WinAPI_WMF.WMMEDIATYPE_Audio)
         Dim wfx As New WinAPI_WinMM.WaveFormatEx, bSuccess As Boolean, bVBR As Boolean
 
         ' Finishes any file still being written, which also resets the time stamp to zero for the
@@ -356,7 +350,7 @@ Partial Public Class EncoderWMA
                 intCurValue = 100000
                 intCurStreamConfig = -1
                 For j = 0 To GetCodecFormatCount(i) - 1
-                    m_clsCodecInfo3.GetCodecFormat(gdSysamp, i, j, m_clsStreamConfig)
+                    m_clsCodecInfo3.GetCodecFormat(guidType, i, j, m_clsStreamConfig)
                     pMediaProps = CType(m_clsStreamConfig, WinAPI_WMF.IWMMediaProps)
                     pMediaProps.GetMediaType(Nothing, intLen)
                     ReDim pbData(intLen - 1)
@@ -366,7 +360,7 @@ Partial Public Class EncoderWMA
                     System.Runtime.InteropServices.Marshal.PtrToStructure(intFormatHandle.AddrOfPinnedObject(), mt)
                     intFormatHandle.Free()
 
-                    If mt.majortype = gdSysamp Then
+                    If mt.majortype = guidType Then
                         ' Only formats of these two subtypes take part in bitrate matching.
                         If mt.subtype = New Guid("00000162-0000-0010-8000-00AA00389B71") Or mt.subtype = New Guid("00000161-0000-0010-8000-00AA00389B71") Then
                             m_clsStreamConfig.GetBitrate(intBitrate)
@@ -419,7 +413,7 @@ Partial Public Class EncoderWMA
             End If
             ' The format is used as the codec enumerates it under the current VBR setting, without
             ' going through CreateAudioStream.
-            m_clsCodecInfo3.GetCodecFormat(gdSysamp, m_intSelectedCodec, m_intSelectedFormat, m_clsStreamConfig)
+            m_clsCodecInfo3.GetCodecFormat(guidType, m_intSelectedCodec, m_intSelectedFormat, m_clsStreamConfig)
             m_clsStreamConfig.SetStreamNumber(1)
             m_clsProfile.AddStream(m_clsStreamConfig)
         End If
@@ -448,7 +442,7 @@ Partial Public Class EncoderWMA
 
             ' Only an input format of this subtype is read as WaveFormatEx. It is accepted only
             ' when its rate, channel count and 16 bits match what Encode supplies.
-            If mt.subtype = New Guid("00000001-0000-0010-8000-00AA00389B71") Then
+            If mt.subtype = New Guid(WinAPI_WMF.WMMEDIASUBTYPE_PCM) Then
                 System.Runtime.InteropServices.Marshal.PtrToStructure(mt.pbFormat, wfx)
                 If wfx.nSamplesPerSec = intSamplerate Then
                     If wfx.nChannels = intChannels Then
