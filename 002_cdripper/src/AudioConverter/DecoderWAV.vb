@@ -1,4 +1,3 @@
-Imports cdripper.Helpers
 Imports System.Runtime.InteropServices
 
 Namespace AudioConverter
@@ -209,16 +208,15 @@ Namespace AudioConverter
             Dim hdlACMout As GCHandle
             Dim p As System.IntPtr
 
-            Dim lngOpen As Integer = WinAPI_ACM.ACM_STREAMCONVERTF_BLOCKALIGN
-            Dim lngPrepare As Integer
+            Dim lngFlags As Integer = WinAPI_ACM.ACM_STREAMCONVERTF_BLOCKALIGN
             Dim strmConvert As New WinAPI_ACM.AcmStreamHeader
 
             ' START goes only on the first conversion after the stream opens, and END only on the
             ' final block. If both apply, START is sent.
             If m_blnFirst Then
-                lngOpen = lngOpen Or WinAPI_ACM.ACM_STREAMCONVERTF_START
+                lngFlags = lngFlags Or WinAPI_ACM.ACM_STREAMCONVERTF_START
             ElseIf blnlastConv Then
-                lngOpen = lngOpen Or WinAPI_ACM.ACM_STREAMCONVERTF_END
+                lngFlags = lngFlags Or WinAPI_ACM.ACM_STREAMCONVERTF_END
 
             End If
             hdlACMIn = GCHandle.Alloc(m_btInput, GCHandleType.Pinned)
@@ -234,11 +232,11 @@ Namespace AudioConverter
             End With
 
             Marshal.StructureToPtr(strmConvert, p, False)
-            lngPrepare = WinAPI_ACM.acmStreamPrepareHeader(m_acmStream, p, 0)
+            WinAPI_ACM.acmStreamPrepareHeader(m_acmStream, p, 0)
 
             ' Cleared before the call, so START is not repeated even if this conversion fails.
             m_blnFirst = False
-            If 0 = WinAPI_ACM.acmStreamConvert(m_acmStream, p, lngOpen) Then
+            If 0 = WinAPI_ACM.acmStreamConvert(m_acmStream, p, lngFlags) Then
                 Marshal.PtrToStructure(p, strmConvert)
                 With strmConvert
                     intInLenUsed = .cbSrcLengthUsed
@@ -400,7 +398,7 @@ Namespace AudioConverter
             ' 16-bit gives 176400 bytes/s, so 88200 bytes. acmStreamSize then derives the matching
             ' input size.
             m_intOutputLen = 0.5 * m_wfxOut.nAvgBytesPerSec
-            lngError = WinAPI_ACM.acmStreamSize(m_acmStream, m_intOutputLen, m_intInputLen, 1)
+            lngError = WinAPI_ACM.acmStreamSize(m_acmStream, m_intOutputLen, m_intInputLen, WinAPI_ACM.ACM_STREAMSIZEF.ACM_STREAMSIZEF_DESTINATION)
             If Not lngError = 0 Then
                 WinAPI_ACM.acmStreamClose(m_acmStream, 0)
                 m_acmStream = 0
@@ -428,7 +426,7 @@ Namespace AudioConverter
             If hWav = 0 Then Return Nothing
 
             strParent.fccType = WinAPI_WinMM.mmioStringToFOURCC("WAVE", 0)
-            lngError = WinAPI_WinMM.mmioDescendParent(hWav, strParent, 0, 32)
+            lngError = WinAPI_WinMM.mmioDescendParent(hWav, strParent, 0, WinAPI_WinMM.MMIO_FINDRIFF)
             If Not lngError = 0 Then
                 WinAPI_WinMM.mmioClose(hWav, 0)
                 Return Nothing

@@ -10,7 +10,7 @@ Public Module Helpers
     Public Function CreateWFX(samplerate As Integer, channels As Short, bitspersample As Short) As WinAPI_WinMM.WaveFormatEx
         Dim r As WinAPI_WinMM.WaveFormatEx = New WinAPI_WinMM.WaveFormatEx()
         With r
-            .wFormatTag = 1 ' PCM
+            .wFormatTag = WinAPI_WinMM.WAVE_FORMAT_PCM
             .nChannels = channels
             .nSamplesPerSec = samplerate
             .wBitsPerSample = bitspersample
