@@ -1,5 +1,4 @@
 Imports cdripper.WinAPI_Vorbis
-Imports _FileHandle = System.IntPtr
 
 Namespace AudioConverter
 Partial Public Class DecoderOGG
@@ -16,7 +15,6 @@ Partial Public Class DecoderOGG
     Private m_sngBuffer() As Single
     Private m_intPosInBuffer, m_intBufferData As Integer
     Private m_intDuration, m_intCurPos As Integer
-    Private m_hFile As IntPtr
     Private m_blnEOS As Boolean
     Private m_clsTags As List(Of TagItem)
 
@@ -146,10 +144,10 @@ Partial Public Class DecoderOGG
     ''' range -1 to just under 1.
     ''' </summary>
     Private Function FillBuffer() As Boolean
-        Dim sngData(0 To BUFFER_SIZE - 1) As Short
+        Dim shtData(0 To BUFFER_SIZE - 1) As Short
         Dim intCount, intBytes, intBitstream As Integer
 
-        intBytes = ov_read(m_vf, sngData, BUFFER_SIZE * 2, byte_packing.little_endian, word_size.sixteen_bit, 1, intBitstream)
+        intBytes = ov_read(m_vf, shtData, BUFFER_SIZE * 2, byte_packing.little_endian, word_size.sixteen_bit, 1, intBitstream)
         intBytes = intBytes \ 2 'ov_read returns byte data, we have 16 bit data, so 2 bytes = 1 sample
         ' A negative result is a decode error, so the stored buffer and position are left as they
         ' were.
@@ -158,7 +156,7 @@ Partial Public Class DecoderOGG
         ReDim m_sngBuffer(0 To intBytes - 1)
 
         For intCount = 0 To intBytes - 1
-            m_sngBuffer(intCount) = sngData(intCount) / 32768.0
+            m_sngBuffer(intCount) = shtData(intCount) / 32768.0
         Next intCount
 
         ' Zero bytes means end of stream, so the buffer is emptied and EndOfStream turns True.

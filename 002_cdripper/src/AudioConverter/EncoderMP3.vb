@@ -293,7 +293,7 @@ Partial Public Class EncoderMP3
     End Function
     Public Function Encode(ByVal buffer_samples() As Single, ByVal buffer_len As Integer, ByRef buffer_used As Integer) As Boolean Implements AudioEncoder.Encode
         Dim l_bytarrBuffer() As Byte
-        Dim l_larrinput_buffer(buffer_len - 1) As Int16
+        Dim l_shtarrInputBuffer(buffer_len - 1) As Int16
         Dim outdata_handle As System.Runtime.InteropServices.GCHandle
         Dim retcode As Integer
         Dim outdata_len As Integer
@@ -323,16 +323,16 @@ Partial Public Class EncoderMP3
             ' Maps the -1.0..1.0 float range onto 16-bit; input outside it is clipped, so CShort
             ' never overflows with the buffer pinned. Example: 0.5 * 32767 = 16383.5, which rounds
             ' to 16384.
-            l_larrinput_buffer(i) = CShort(Math.Max(-1.0F, Math.Min(1.0F, buffer_samples(i))) * 32767.0)
+            l_shtarrInputBuffer(i) = CShort(Math.Max(-1.0F, Math.Min(1.0F, buffer_samples(i))) * 32767.0)
         Next
 
 
         If WinAPI_Lame.lame_get_num_channels(m_pFormat) = 2 Then
             ' Stereo input is passed as one interleaved L,R buffer.
-            retcode = WinAPI_Lame.lame_encode_buffer_interleaved(m_pFormat, l_larrinput_buffer, num_samples_per_channel, outdata_handle.AddrOfPinnedObject(), outdata_len)
+            retcode = WinAPI_Lame.lame_encode_buffer_interleaved(m_pFormat, l_shtarrInputBuffer, num_samples_per_channel, outdata_handle.AddrOfPinnedObject(), outdata_len)
         Else
             ' Mono passes Nothing for the right channel.
-            retcode = WinAPI_Lame.lame_encode_buffer(m_pFormat, l_larrinput_buffer, Nothing, num_samples_per_channel, outdata_handle.AddrOfPinnedObject(), outdata_len)
+            retcode = WinAPI_Lame.lame_encode_buffer(m_pFormat, l_shtarrInputBuffer, Nothing, num_samples_per_channel, outdata_handle.AddrOfPinnedObject(), outdata_len)
         End If
 
         outdata_handle.Free()
@@ -344,8 +344,6 @@ Partial Public Class EncoderMP3
             ' Every sample is reported as consumed, whatever byte count was produced.
             buffer_used = buffer_len
             Return True
-        Else
-
         End If
     End Function
 #End Region
@@ -386,7 +384,7 @@ Partial Public Class EncoderMP3
         ReDim Preserve l_clsTags.Comments(27)
 
         ' Marks the start of the tag block.
-        l_clsTags.Tag = CStr("TAG")
+        l_clsTags.Tag = "TAG"
         ' 255 means no genre.
         l_clsTags.Genre = &HFF
 

@@ -232,8 +232,6 @@ Partial Public Class EncoderWMA
                 Return 1
             End Try
             Return 0
-        Else
-
         End If
 
     End Function
