@@ -159,13 +159,13 @@ Public Class EncoderOGG
         ' False, so a later Close or Init does not clear the freed native state.
         m_FileOut = New FileStream(output, FileMode.Create)
 
-        Dim og As IntPtr, op As IntPtr, comments As IntPtr
+        Dim header As IntPtr, headerCode As IntPtr, headerComm As IntPtr
 
         ' Scratch packets for the three Vorbis headers. They are freed on every exit, and on
         ' success only after the headers are written.
-        og = Marshal.AllocHGlobal(STRUCT_SIZE)
-        comments = Marshal.AllocHGlobal(STRUCT_SIZE)
-        op = Marshal.AllocHGlobal(STRUCT_SIZE)
+        header = Marshal.AllocHGlobal(STRUCT_SIZE)
+        headerComm = Marshal.AllocHGlobal(STRUCT_SIZE)
+        headerCode = Marshal.AllocHGlobal(STRUCT_SIZE)
 
         AllocStructs()
         Dim res As Integer
@@ -174,7 +174,7 @@ Public Class EncoderOGG
             Case OggEncoderMode.Bitrate
                 ' Managed setup, then the control call, then setup_init. A negative result skips
                 ' the rest and reaches the failure check below.
-                res = WinAPI_Vorbis.vorbis_encode_setup_managed(m_vi, CInt(channels), samplerate, m_intBitrateMax, m_intBitrateNom, m_intBitrateMin)
+                res = WinAPI_Vorbis.vorbis_encode_setup_managed(m_vi, channels, samplerate, m_intBitrateMax, m_intBitrateNom, m_intBitrateMin)
                 If res < 0 Then Exit Select
 
                 res = WinAPI_Vorbis.vorbis_encode_ctl(m_vi, 21, New System.IntPtr(0))
@@ -194,9 +194,9 @@ Public Class EncoderOGG
             m_FileOut = Nothing
             FreeStructs()
 
-            Marshal.FreeHGlobal(og)
-            Marshal.FreeHGlobal(op)
-            Marshal.FreeHGlobal(comments)
+            Marshal.FreeHGlobal(header)
+            Marshal.FreeHGlobal(headerCode)
+            Marshal.FreeHGlobal(headerComm)
 
             Return False
         End If
@@ -223,9 +223,9 @@ Public Class EncoderOGG
             m_FileOut = Nothing
             FreeStructs()
 
-            Marshal.FreeHGlobal(og)
-            Marshal.FreeHGlobal(op)
-            Marshal.FreeHGlobal(comments)
+            Marshal.FreeHGlobal(header)
+            Marshal.FreeHGlobal(headerCode)
+            Marshal.FreeHGlobal(headerComm)
 
             Return False
         End If
@@ -237,9 +237,9 @@ Public Class EncoderOGG
             m_FileOut = Nothing
             FreeStructs()
 
-            Marshal.FreeHGlobal(og)
-            Marshal.FreeHGlobal(op)
-            Marshal.FreeHGlobal(comments)
+            Marshal.FreeHGlobal(header)
+            Marshal.FreeHGlobal(headerCode)
+            Marshal.FreeHGlobal(headerComm)
 
             Return False
         End If
@@ -255,19 +255,19 @@ Public Class EncoderOGG
             m_FileOut = Nothing
             FreeStructs()
 
-            Marshal.FreeHGlobal(og)
-            Marshal.FreeHGlobal(op)
-            Marshal.FreeHGlobal(comments)
+            Marshal.FreeHGlobal(header)
+            Marshal.FreeHGlobal(headerCode)
+            Marshal.FreeHGlobal(headerComm)
 
             Return False
         End If
 
         ' The identification, comment and setup headers must enter the stream before any audio
         ' packet.
-        WinAPI_Vorbis.vorbis_analysis_headerout(m_vd, m_vc, og, comments, op)
-        WinAPI_Vorbis.ogg_stream_packetin(m_os, og)
-        WinAPI_Vorbis.ogg_stream_packetin(m_os, comments)
-        WinAPI_Vorbis.ogg_stream_packetin(m_os, op)
+        WinAPI_Vorbis.vorbis_analysis_headerout(m_vd, m_vc, header, headerComm, headerCode)
+        WinAPI_Vorbis.ogg_stream_packetin(m_os, header)
+        WinAPI_Vorbis.ogg_stream_packetin(m_os, headerComm)
+        WinAPI_Vorbis.ogg_stream_packetin(m_os, headerCode)
 
         ' Flushing puts the header packets on their own pages ahead of the first audio page.
         If Not WriteStream(True) Then
@@ -275,9 +275,9 @@ Public Class EncoderOGG
             m_FileOut = Nothing
             FreeStructs()
 
-            Marshal.FreeHGlobal(og)
-            Marshal.FreeHGlobal(op)
-            Marshal.FreeHGlobal(comments)
+            Marshal.FreeHGlobal(header)
+            Marshal.FreeHGlobal(headerCode)
+            Marshal.FreeHGlobal(headerComm)
 
             Return False
         End If
@@ -286,9 +286,9 @@ Public Class EncoderOGG
         m_intEncChannels = channels
         m_intEncSamplerate = samplerate
 
-        Marshal.FreeHGlobal(og)
-        Marshal.FreeHGlobal(op)
-        Marshal.FreeHGlobal(comments)
+        Marshal.FreeHGlobal(header)
+        Marshal.FreeHGlobal(headerCode)
+        Marshal.FreeHGlobal(headerComm)
 
         Return True
     End Function
