@@ -67,7 +67,7 @@ Public Module WinAPI_ACM
         <MarshalAs(UnmanagedType.ByValArray, SizeConst:=10)> Public dwRsvdDriver As Integer()
     End Class
     Public Declare Function acmStreamSize Lib "msacm32" (ByVal has As IntPtr, ByVal cbInput As Integer, ByRef pdwOutputBytes As Integer, ByVal fdwSize As Integer) As Integer
-    Public Declare Function acmStreamPrepareHeader Lib "msacm32" Alias "acmStreamPrepareHeader" (ByVal has As IntPtr, ByVal pAsh As IntPtr, ByVal dwPreprare As Integer) As Integer
+    Public Declare Function acmStreamPrepareHeader Lib "msacm32" Alias "acmStreamPrepareHeader" (ByVal has As IntPtr, ByVal pAsh As IntPtr, ByVal dwPrepare As Integer) As Integer
     Public Declare Function acmStreamUnprepareHeader Lib "msacm32" Alias "acmStreamUnprepareHeader" (ByVal has As IntPtr, ByVal pAsh As IntPtr, ByVal fdwUnprepare As Integer) As Integer
     ''' <summary>
     ''' pHas receives the stream handle, and the format pointers must reference marshaled

@@ -104,7 +104,7 @@ Public Module WinAPI_Lame
         STANDARD_FAST = 1004
         EXTREME_FAST = 1005
         MEDIUM = 1006
-        MEDIUAM_FAST = 1007
+        MEDIUM_FAST = 1007
     End Enum
 
     ''' <summary>

@@ -194,16 +194,16 @@ Public Module WinAPI_WMF
         Function GetCodecFormatDesc(<[In](), MarshalAs(UnmanagedType.LPStruct)> ByVal guidType As Guid, <[In]()> ByVal dwCodecIndex As Int32, <[In]()> ByVal dwFormatIndex As Int32, <Out()> ByRef ppIStreamConfig As IWMStreamConfig, <Out(), MarshalAs(UnmanagedType.LPWStr)> ByVal wszDesc As String, <[In](), Out()> ByRef pcchDesc As Int32) As Int32
         ''' <summary>
         ''' pValue is an unmanaged buffer of pdwSize bytes that the caller allocates. Its contents
-        ''' are read according to pTye.
+        ''' are read according to pType.
         ''' </summary>
-        Function GetCodecFormatProp(<[In](), MarshalAs(UnmanagedType.LPStruct)> ByVal guidType As Guid, <[In]()> ByVal dwCodecIndex As Int32, <[In]()> ByVal dwFormatIndex As Int32, <[In](), MarshalAs(UnmanagedType.LPWStr)> ByVal pszName As String, <Out()> ByRef pTye As WMT_ATTR_DATATYPE, <Out()> ByVal pValue As IntPtr, <[In](), Out()> ByRef pdwSize As Int32) As Int32
-        Function GetCodecProp(<[In](), MarshalAs(UnmanagedType.LPStruct)> ByVal guidType As Guid, <[In]()> ByVal dwCodecIndex As Int32, <[In](), MarshalAs(UnmanagedType.LPWStr)> ByVal pszName As String, <Out()> ByRef pTye As WMT_ATTR_DATATYPE, <Out()> ByVal pValue As IntPtr, <[In](), Out()> ByRef pdwSize As Int32) As Int32
+        Function GetCodecFormatProp(<[In](), MarshalAs(UnmanagedType.LPStruct)> ByVal guidType As Guid, <[In]()> ByVal dwCodecIndex As Int32, <[In]()> ByVal dwFormatIndex As Int32, <[In](), MarshalAs(UnmanagedType.LPWStr)> ByVal pszName As String, <Out()> ByRef pType As WMT_ATTR_DATATYPE, <Out()> ByVal pValue As IntPtr, <[In](), Out()> ByRef pdwSize As Int32) As Int32
+        Function GetCodecProp(<[In](), MarshalAs(UnmanagedType.LPStruct)> ByVal guidType As Guid, <[In]()> ByVal dwCodecIndex As Int32, <[In](), MarshalAs(UnmanagedType.LPWStr)> ByVal pszName As String, <Out()> ByRef pType As WMT_ATTR_DATATYPE, <Out()> ByVal pValue As IntPtr, <[In](), Out()> ByRef pdwSize As Int32) As Int32
         ''' <summary>
         ''' A setting made here, such as g_wszVBREnabled or g_wszNumPasses, changes which formats
         ''' later GetCodecFormatCount and GetCodecFormat calls list for that codec.
         ''' </summary>
         Function SetCodecEnumerationSetting(<MarshalAs(UnmanagedType.LPStruct)> ByVal guidType As Guid, ByVal dwCodecIndex As Int32, <MarshalAs(UnmanagedType.LPWStr)> ByVal pszName As String, ByVal ThisType As WMT_ATTR_DATATYPE, <MarshalAs(UnmanagedType.LPArray)> ByVal pValue As Byte(), ByVal dwSize As Int32) As Int32
-        Function GetCodecEnumerationSetting(<[In](), MarshalAs(UnmanagedType.LPStruct)> ByVal guidType As Guid, <[In]()> ByVal dwCodecIndex As Int32, <[In](), MarshalAs(UnmanagedType.LPWStr)> ByVal pszName As String, <Out()> ByRef pTye As WMT_ATTR_DATATYPE, <Out(), MarshalAs(UnmanagedType.LPArray)> ByVal pValue As Byte(), <[In](), Out()> ByRef pdwSize As Int32) As Int32
+        Function GetCodecEnumerationSetting(<[In](), MarshalAs(UnmanagedType.LPStruct)> ByVal guidType As Guid, <[In]()> ByVal dwCodecIndex As Int32, <[In](), MarshalAs(UnmanagedType.LPWStr)> ByVal pszName As String, <Out()> ByRef pType As WMT_ATTR_DATATYPE, <Out(), MarshalAs(UnmanagedType.LPArray)> ByVal pValue As Byte(), <[In](), Out()> ByRef pdwSize As Int32) As Int32
 
     End Interface
 
@@ -231,7 +231,7 @@ Public Module WinAPI_WMF
         Function AddMarker(<[In](), MarshalAs(UnmanagedType.LPWStr)> ByVal pwszMarkerName As String, <[In]()> ByVal cnsMarkerTime As Long) As Int32
         Function RemoveMarker(<[In]()> ByVal wIndex As Int16) As Int32
         Function GetScriptCount(<Out()> ByRef pcScripts As Int16) As Int32
-        Function GetScript(<[In]()> ByVal wIndex As Int16, <Out(), MarshalAs(UnmanagedType.LPWStr)> ByVal pwszType As String, <[In](), Out()> ByRef pcchTypeLen As Int16, <Out(), MarshalAs(UnmanagedType.LPWStr)> ByVal pwszCommand As String, <[In](), Out()> ByRef pcchComandLen As Int16, <Out()> ByRef pcnsScriptTime As Long) As Int32
+        Function GetScript(<[In]()> ByVal wIndex As Int16, <Out(), MarshalAs(UnmanagedType.LPWStr)> ByVal pwszType As String, <[In](), Out()> ByRef pcchTypeLen As Int16, <Out(), MarshalAs(UnmanagedType.LPWStr)> ByVal pwszCommand As String, <[In](), Out()> ByRef pcchCommandLen As Int16, <Out()> ByRef pcnsScriptTime As Long) As Int32
         Function AddScript(<[In](), MarshalAs(UnmanagedType.LPWStr)> ByVal pwszType As String, <[In](), MarshalAs(UnmanagedType.LPWStr)> ByVal pwszCommand As String, <[In]()> ByVal cnsScriptTime As Long) As Int32
         Function RemoveScript(<[In]()> ByVal wIndex As Int16) As Int32
     End Interface
@@ -253,7 +253,7 @@ Public Module WinAPI_WMF
         Function AddMarker(<[In](), MarshalAs(UnmanagedType.LPWStr)> ByVal pwszMarkerName As String, <[In]()> ByVal cnsMarkerTime As Long) As Int32
         Function RemoveMarker(<[In]()> ByVal wIndex As Int16) As Int32
         Function GetScriptCount(<Out()> ByRef pcScripts As Int16) As Int32
-        Function GetScript(<[In]()> ByVal wIndex As Int16, <Out(), MarshalAs(UnmanagedType.LPWStr)> ByVal pwszType As String, <[In](), Out()> ByRef pcchTypeLen As Int16, <Out(), MarshalAs(UnmanagedType.LPWStr)> ByVal pwszCommand As String, <[In](), Out()> ByRef pcchComandLen As Int16, <Out()> ByRef pcnsScriptTime As Long) As Int32
+        Function GetScript(<[In]()> ByVal wIndex As Int16, <Out(), MarshalAs(UnmanagedType.LPWStr)> ByVal pwszType As String, <[In](), Out()> ByRef pcchTypeLen As Int16, <Out(), MarshalAs(UnmanagedType.LPWStr)> ByVal pwszCommand As String, <[In](), Out()> ByRef pcchCommandLen As Int16, <Out()> ByRef pcnsScriptTime As Long) As Int32
         Function AddScript(<[In](), MarshalAs(UnmanagedType.LPWStr)> ByVal pwszType As String, <[In](), MarshalAs(UnmanagedType.LPWStr)> ByVal pwszCommand As String, <[In]()> ByVal cnsScriptTime As Long) As Int32
         Function RemoveScript(<[In]()> ByVal wIndex As Int16) As Int32
         Function GetCodecInfoCount(<Out()> ByRef pcCodecInfos As Int32) As Int32
@@ -277,7 +277,7 @@ Public Module WinAPI_WMF
         Function AddMarker(<[In](), MarshalAs(UnmanagedType.LPWStr)> ByVal pwszMarkerName As String, <[In]()> ByVal cnsMarkerTime As Long) As Int32
         Function RemoveMarker(<[In]()> ByVal wIndex As Int16) As Int32
         Function GetScriptCount(<Out()> ByRef pcScripts As Int16) As Int32
-        Function GetScript(<[In]()> ByVal wIndex As Int16, <Out(), MarshalAs(UnmanagedType.LPWStr)> ByVal pwszType As String, <[In](), Out()> ByRef pcchTypeLen As Int16, <Out(), MarshalAs(UnmanagedType.LPWStr)> ByVal pwszCommand As String, <[In](), Out()> ByRef pcchComandLen As Int16, <Out()> ByRef pcnsScriptTime As Long) As Int32
+        Function GetScript(<[In]()> ByVal wIndex As Int16, <Out(), MarshalAs(UnmanagedType.LPWStr)> ByVal pwszType As String, <[In](), Out()> ByRef pcchTypeLen As Int16, <Out(), MarshalAs(UnmanagedType.LPWStr)> ByVal pwszCommand As String, <[In](), Out()> ByRef pcchCommandLen As Int16, <Out()> ByRef pcnsScriptTime As Long) As Int32
         Function AddScript(<[In](), MarshalAs(UnmanagedType.LPWStr)> ByVal pwszType As String, <[In](), MarshalAs(UnmanagedType.LPWStr)> ByVal pwszCommand As String, <[In]()> ByVal cnsScriptTime As Long) As Int32
         Function RemoveScript(<[In]()> ByVal wIndex As Int16) As Int32
         Function GetCodecInfoCount(<Out()> ByRef pcCodecInfos As Int32) As Int32
@@ -556,7 +556,7 @@ Public Module WinAPI_WMF
         ''' what SetOutputProps takes to choose that format.
         ''' </summary>
         Function GetOutputFormat(<[In]()> ByVal dwOutputNum As Int32, <[In]()> ByVal dwFormatNum As Int32, <Out()> ByRef ppProps As IWMOutputMediaProps) As Int32
-        Function GetOutputNumberForStreams(<[In]()> ByVal wStreamNum As Int16, <Out()> ByRef pdwOuputNum As Int32) As Int32
+        Function GetOutputNumberForStreams(<[In]()> ByVal wStreamNum As Int16, <Out()> ByRef pdwOutputNum As Int32) As Int32
         Function GetStreamNumberForOutput(<[In]()> ByVal dwOutputNum As Int32, <Out()> ByRef pdwStreamNum As Int16) As Int32
         ''' <summary>
         ''' This is the largest sample the output can deliver, so it suits sizing a copy buffer once
@@ -587,7 +587,7 @@ Public Module WinAPI_WMF
         ''' has been set.
         ''' </summary>
         Function GetInputProps(<[In]()> ByVal dwInputNum As Int32, <Out()> ByRef ppInput As IWMInputMediaProps) As Int32
-        Function SetInputProps(<[In]()> ByVal dwInputNum As Int32, <[In]()> ByVal pInpu As IWMInputMediaProps) As Int32
+        Function SetInputProps(<[In]()> ByVal dwInputNum As Int32, <[In]()> ByVal pInput As IWMInputMediaProps) As Int32
         Function GetInputFormatCount(<[In]()> ByVal dwInputNumber As Int32, <Out()> ByRef pcFormats As Int32) As Int32
         Function GetInputFormat(<[In]()> ByVal dwInputNumber As Int32, <[In]()> ByVal dwFormatNumber As Int32, <Out()> ByRef pProps As IWMInputMediaProps) As Int32
         Function BeginWriting() As Int32
@@ -627,7 +627,7 @@ Public Module WinAPI_WMF
     <ComImportAttribute(), _
         Guid("96406BE3-2B2B-11d3-B36B-00C04F6108FF"), _
         InterfaceType(ComInterfaceType.InterfaceIsIUnknown), ComVisibleAttribute(True)> _
-    Public Interface IWMWriteradvanced
+    Public Interface IWMWriterAdvanced
         Function GetSinkCount(<Out()> ByRef pcSinks As Int32) As Int32
         Function GetSink(<[In]()> ByVal dwSinkNum As Int32, <Out()> ByRef ppSink As IWMWriterSink) As Int32
         Function AddSink(<[In]()> ByVal pSink As IWMWriterSink) As Int32
